@@ -612,8 +612,7 @@ Public Class Utils
     End Sub
 
     Public Shared Function Is_IP(ByVal ip As String) As Boolean
-        ' ^[1-9]*\.[1-9]*\.[1-9]*\.[1-9]*$
-        Dim reg = "^[1-9]*\.[1-9]*\.[1-9]*\.[1-9]*$"
+        Dim reg = "^[0-9]*\.[0-9]*\.[0-9]*\.[0-9]*$"
         If System.Text.RegularExpressions.Regex.IsMatch(ip, reg) Then
 
             Return True

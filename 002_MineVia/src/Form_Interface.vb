@@ -1,5 +1,5 @@
 Partial Public Class Form_Interface
-    Inherits FB_Socket.GUI_Interface
+    Implements FB_Socket.GUI_Interface
 
     Private sci As FB_Socket.Socket_Connection_Interface
     Private f As Manager_Main_Form
@@ -61,7 +61,8 @@ Partial Public Class Form_Interface
     End Function
     Sub handle_Flash_Data_Received(ByVal ip_port As String, ByVal strReturnData As String, ByRef done_wait_for_next As Boolean)
 
-        done_wait_for_next = True
+        ' Only a connection that has ended (no data, or the policy file sent) is not read again.
+        done_wait_for_next = strReturnData.Trim(Chr(0)) = "" OrElse strReturnData.Contains("policy-file-request")
 
         If ip_port Is Nothing Then Exit Sub     '   may be a reminder
 

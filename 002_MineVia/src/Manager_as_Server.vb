@@ -53,7 +53,7 @@ Public Class Manager_as_Server
         Me.fi.handle_Flash_New_Connect(ip_port)
     End Sub
 
-    Public Function start_IP_Servers() As String
+    Public Function start_IP_Servers() As String Implements FB_Socket.Socket_Connection_Interface.start_IP_Servers
         Me.fi.MyPrint(Nothing, "Listening on TCP ports, Flash:" & Me.FLASH_TCP_LISTEN_PORT & " Asp:" & Me.ASP_TCP_LISTEN_PORT & ".", False, True, True)
         Dim res = MyBase._start_TCP_Servers()
         Return res
