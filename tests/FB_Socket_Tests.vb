@@ -142,9 +142,12 @@ Public Class Socket_Client_Tests
         Try
             Assert.Null(client.Connect_to_FB_Router())
             Using m As TcpClient = router.AcceptTcpClient()
-                Dim buf(99) As Byte
-                Dim n As Integer = m.GetStream().Read(buf, 0, 100)
-                Assert.StartsWith("<This_Is_Manager_Connection Site=""http://site/sub""/>", Text.Encoding.UTF8.GetString(buf, 0, n))
+                m.ReceiveTimeout = 5000
+                ' The shared keep-alive timer may send its Manager_Is_Alive first.
+                Dim buf(999) As Byte, got As String = ""
+                While Not got.Contains("<This_Is_Manager_Connection Site=""http://site/sub""/>")
+                    got &= Text.Encoding.UTF8.GetString(buf, 0, m.GetStream().Read(buf, 0, 1000))
+                End While
                 Send(m, "<ROUTER_Message Type=""A""/>" & Chr(0) & "<ROUTER_Message Type=""B"">")
                 Threading.Thread.Sleep(300)
                 Send(m, "<Text_Message Text=""x""/></ROUTER_Message>" & Chr(0))

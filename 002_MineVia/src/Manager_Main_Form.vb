@@ -19,7 +19,8 @@ Public Class Manager_Main_Form
         Shutting_Down = True
         Utils.ShowMessageBoxAtPointer("התקשורת עם הנתב נותקה" & vbNewLine & _
         "נא לברר ולהריץ שוב")
-        Application.Exit()
+        ' On a socket or web thread: only on the UI thread does Exit end its message loop.
+        Me.Invoke(New MethodInvoker(AddressOf Application.Exit))
         Shutting_Down = True
     End Sub
 
@@ -216,7 +217,8 @@ Public Class Manager_Main_Form
             Utils.ShowMessageBoxAtPointer("איתחול מול שרת ה-Web נכשל" & vbNewLine & _
             "נא לבדוק תקינות קובץ ini" & vbNewLine & _
             "ולהפעיל שוב")
-            Application.Exit()
+            ' On a socket or web thread: only on the UI thread does Exit end its message loop.
+            Me.Invoke(New MethodInvoker(AddressOf Application.Exit))
         End Try
         MyPrint(Nothing, "Success call to WebService: Report_on_Manager_Start.", False, False, True)
     End Sub
