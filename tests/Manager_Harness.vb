@@ -1,32 +1,63 @@
 Imports MineVia
 
 ''' <summary>
-''' Runs MineVia's main window as the program does: from a folder of its own holding the ini, the
-''' icon and the data folder, on a UI thread of its own, beside the web service stand-in.
+''' A folder of its own to run MineVia's code from, holding a copy of the shipped database, with
+''' Nickname_DB's shared connection not yet opened on it.
+''' </summary>
+Public Class Run_Folder
+    Implements IDisposable
+
+    Public dir As String = Path.Combine(Path.GetTempPath(), "minevia-" & Guid.NewGuid().ToString("N"))
+    Protected src As String = Path.Combine(AppContext.BaseDirectory, "../../../../002_MineVia/src")
+    Private Shared ReadOnly old_dir As String = Directory.GetCurrentDirectory()
+
+    Sub New()
+        Directory.CreateDirectory(dir & "/icons")
+        Directory.CreateDirectory(dir & "/data")
+        File.Copy(src & "/data/FBFBServer.mdb", dir & "/data/FBFBServer.mdb")
+        Directory.SetCurrentDirectory(dir)
+        GetType(Nickname_DB).GetField("connection", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>Runs the SQL through Nickname_DB and gives each row's columns joined by "|".</summary>
+    Public Function Query(ByVal sql As String, ParamArray columns() As String) As List(Of String)
+        Dim command = Nickname_DB.get_new_command()
+        command.CommandText = sql
+        Dim reader = command.ExecuteReader()
+        Dim rows As New List(Of String)
+        While reader.Read()
+            rows.Add(String.Join("|", columns.Select(Function(c) CStr(reader(c)))))
+        End While
+        Return rows
+    End Function
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        Directory.SetCurrentDirectory(old_dir)
+        Directory.Delete(dir, True)
+    End Sub
+End Class
+
+''' <summary>
+''' Runs MineVia's main window as the program does: from a Run_Folder that also holds the ini and
+''' the icon, on a UI thread of its own, beside the web service stand-in.
 ''' </summary>
 Public Class Manager_Harness
-    Implements IDisposable
+    Inherits Run_Folder
 
     Public form As Manager_Main_Form
     Public ws As FB_WS_Stand_In.Service
     Public flash_port As Integer = Free_Port(), asp_port As Integer = Free_Port(), ws_port As Integer = Free_Port()
-    Public dir As String = Path.Combine(Path.GetTempPath(), "minevia-" & Guid.NewGuid().ToString("N"))
     Private ui As Threading.Thread
     Private shown As New Threading.ManualResetEventSlim()
-    Private Shared ReadOnly old_dir As String = Directory.GetCurrentDirectory()
 
     Sub New(Optional ByVal mode As String = "Server_Mode", Optional ByVal router_port As Integer = 0, Optional ByVal start_ws As Boolean = True)
-        Dim src As String = Path.Combine(AppContext.BaseDirectory, "../../../../002_MineVia/src")
         ' The program takes its first argument as the account; here that is the test host's.
         Dim args As String() = Environment.GetCommandLineArgs()
         Dim prefix As String = If(args.Length > 1, args(1) & "_", "")
-        Directory.CreateDirectory(dir & "/icons")
-        Directory.CreateDirectory(dir & "/data")
         File.Copy(src & "/icons/MineVia.ico", dir & "/icons/" & prefix & "MineVia.ico")
         If mode = "Client_Mode" Then flash_port = router_port
         File.WriteAllLines(dir & "/" & prefix & "MineVia.ini", {"http://localhost:" & ws_port, "ASP", "demo", mode, _
                            flash_port.ToString, asp_port.ToString, "60", "On", "127.0.0.1", "lang=he"})
-        Directory.SetCurrentDirectory(dir)
         Manager_Main_Form.ht_by_ip_port.Clear()
         ws = New FB_WS_Stand_In.Service(ws_port)
         If start_ws Then ws.Start()
@@ -56,9 +87,28 @@ Public Class Manager_Harness
         Return Wait_For(Function() Log().Contains(text))
     End Function
 
+    ''' <summary>A visitor connected to the flash port, once its tab is open.</summary>
+    Public Function Visitor(ByRef key As String) As TcpClient
+        Dim c As TcpClient = Connect(flash_port)
+        key = c.Client.LocalEndPoint.ToString
+        Assert.NotNull(Tab(key))
+        Return c
+    End Function
+
+    ''' <summary>One message from the site's ASP page, on a connection of its own.</summary>
+    Public Sub Asp(ByVal msg As String)
+        Using c As TcpClient = Connect(asp_port)
+            Send(c, msg)
+        End Using
+    End Sub
+
     Public Function Tab(ByVal ip_port As String) As Tab_Info
         Wait_For(Function() Manager_Main_Form.ht_by_ip_port(ip_port) IsNot Nothing)
         Return Manager_Main_Form.ht_by_ip_port(ip_port)
+    End Function
+
+    Public Function Tab_Shows(ByVal ti As Tab_Info, ByVal text As String) As Boolean
+        Return Wait_For(Function() On_UI(Function() ti.text_box.Text).Contains(text))
     End Function
 
     ''' <summary>Types into the input box and clicks a button, as the operator does.</summary>
@@ -69,11 +119,20 @@ Public Class Manager_Harness
               End Sub)
     End Sub
 
+    ''' <summary>Clicks a button whose answer is a message box, and closes the box.</summary>
+    Public Function Click_To_Box(ByVal button As Button, Optional ByVal input As String = Nothing) As Boolean
+        form.BeginInvoke(New Action(Sub() Click(button, input)))
+        Dim box As Form = Message_Box()
+        If box Is Nothing Then Return False
+        box.Invoke(New Action(AddressOf box.Close))
+        Return True
+    End Function
+
     ''' <summary>The message box the program shows from any thread, once it is open.</summary>
     Public Function Message_Box() As Form
         Dim box As Form = Nothing
         Wait_For(Function()
-                     box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) TypeOf f IsNot Manager_Main_Form)
+                     box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name.Contains("MessageBox"))
                      Return box IsNot Nothing
                  End Function)
         Return box
@@ -84,10 +143,9 @@ Public Class Manager_Harness
         Assert.True(ui.Join(20000))
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         If ui.IsAlive Then Close()
         ws.Stop()
-        Directory.SetCurrentDirectory(old_dir)
-        Directory.Delete(dir, True)
+        MyBase.Dispose()
     End Sub
 End Class

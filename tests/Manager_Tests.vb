@@ -10,13 +10,6 @@ Public Class Manager_Server_Mode_Tests
         m.Dispose()
     End Sub
 
-    Private Function Visitor(ByRef key As String) As TcpClient
-        Dim c As TcpClient = Connect(m.flash_port)
-        key = c.Client.LocalEndPoint.ToString
-        Assert.NotNull(m.Tab(key))
-        Return c
-    End Function
-
     <Fact>
     Public Sub Start_Opens_The_Window_For_The_Site_And_Listens()
         Assert.True(m.Wait_Log("Listening on TCP ports, Flash:" & m.flash_port & " Asp:" & m.asp_port & "."))
@@ -27,14 +20,14 @@ Public Class Manager_Server_Mode_Tests
     <Fact>
     Public Sub Visitor_Gets_A_Tab_And_A_Cookie_And_Is_Heard_Until_It_Leaves()
         Dim key As String = Nothing
-        Dim c As TcpClient = Visitor(key)
+        Dim c As TcpClient = m.Visitor(key)
         Dim ti As Tab_Info = m.Tab(key)
         Assert.Equal("127.0.0.1", m.On_UI(Function() ti.tab.Text))
         Send(c, "<Flash_Cookie Id=""""/>" & Chr(0))
         Assert.StartsWith("<Server_Message Type=""4"" Flash_Cookie=""demo-", Read_Message(c))
         For Each text As String In {"one", "two"}
             Send(c, "<Text_Message Text=""" & text & """/>" & Chr(0))
-            Assert.True(Wait_For(Function() m.On_UI(Function() ti.text_box.Text).Contains("RxMsg: " & text)))
+            Assert.True(m.Tab_Shows(ti, "RxMsg: " & text))
         Next
         c.Close()
         Assert.True(Wait_For(Function() ti.closed))
@@ -45,7 +38,7 @@ Public Class Manager_Server_Mode_Tests
     <Fact>
     Public Sub Operator_Sends_To_The_Selected_Visitor_Or_To_Everyone_But_Not_Nothing()
         Dim ka As String = Nothing, kb As String = Nothing
-        Dim a As TcpClient = Visitor(ka), b As TcpClient = Visitor(kb)
+        Dim a As TcpClient = m.Visitor(ka), b As TcpClient = m.Visitor(kb)
         m.On_UI(Sub() m.form.MainTabControl.SelectedTab = m.Tab(kb).tab)
         m.Click(m.form.SendButton, "hello")
         Assert.Equal("<Server_Message Type=""1"" Op=""hello"" />", Read_Message(b))
@@ -53,11 +46,7 @@ Public Class Manager_Server_Mode_Tests
         m.Click(m.form.SendButton, "all")
         Assert.Equal("<Server_Message Type=""1"" Op=""all"" />", Read_Message(a))
         Assert.Equal("<Server_Message Type=""1"" Op=""all"" />", Read_Message(b))
-        m.form.BeginInvoke(New Action(AddressOf m.form.SendButton.PerformClick))
-        Dim box As Form = m.Message_Box()
-        Assert.NotNull(box)
-        box.Invoke(New Action(AddressOf box.Close))
-        Threading.Thread.Sleep(300)
+        Assert.True(m.Click_To_Box(m.form.SendButton))
         Assert.Equal(0, a.Available)
         a.Close() : b.Close()
         Assert.True(Wait_For(Function() m.Tab(ka) Is Nothing AndAlso m.Tab(kb) Is Nothing))

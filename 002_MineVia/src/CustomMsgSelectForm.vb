@@ -10,6 +10,9 @@ Public Class CustomMsgSelectForm
 
         ' Add any initialization after the InitializeComponent() call.
         Me.f = f
+        ' Mono's grid loses the rows that Load fills in behind its new-row line: rows are added
+        ' with the navigator's Add new button instead.
+        TblMessagesDataGridView.AllowUserToAddRows = False
 
     End Sub
 
