@@ -11,6 +11,11 @@ Public Class Run_Folder
     Protected src As String = Path.Combine(AppContext.BaseDirectory, "../../../../002_MineVia/src")
     Private Shared ReadOnly old_dir As String = Directory.GetCurrentDirectory()
 
+    Shared Sub New()
+        ' For what a closing window still logs once its folder is gone.
+        Directory.CreateDirectory(Path.Combine(old_dir, "data"))
+    End Sub
+
     Sub New()
         Directory.CreateDirectory(dir & "/icons")
         Directory.CreateDirectory(dir & "/data")

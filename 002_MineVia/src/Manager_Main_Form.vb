@@ -137,13 +137,9 @@ Public Class Manager_Main_Form
         Dim xml_document As New Xml.XmlDocument ' parse xml
         xml_document.LoadXml(xml_str)
         ' The first node is taken as the ROUTER_Message element, and its first child as the
-        ' payload.
+        ' payload, which only FLASH_DATA reads.
         Dim rm As Xml.XmlElement = xml_document.FirstChild        ' select the first (only) node 
         Dim msg_data As Xml.XmlElement = rm.FirstChild           ' select the first (only) node data
-        ' Any message without a child node is dropped before its type is read.
-        If (msg_data Is Nothing) Then
-            Return
-        End If
         With rm
             If .Name <> "ROUTER_Message" Then
                 Throw New Exception("in handle_Message_Received_at_the_Router. " & rm.Name & " not handled.")
@@ -335,6 +331,7 @@ Public Class Manager_Main_Form
     ''' synchronously.
     ''' </summary>
     Private Sub Form1_Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Shutting_Down = True ' closing the router connection below is no lost connection
         t.Close()
         server.Close_All_Flash_Sockets(True)
         Call_WS_Report_on_Server_Exit()

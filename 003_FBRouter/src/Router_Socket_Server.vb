@@ -57,31 +57,31 @@ Partial Public Class Router_Socket_Server
         _MyPrint(Nothing, txt, False, False, has_critic_data)
     End Sub
 
-    Public Function start_IP_Servers() As String
+    Public Function start_IP_Servers() As String Implements Socket_Connection_Interface.start_IP_Servers
         Return _start_TCP_Servers()
     End Function
 
-    Public Sub Close_All_Flash_Sockets(ByVal close_server As Boolean)
+    Public Sub Close_All_Flash_Sockets(ByVal close_server As Boolean) Implements Socket_Connection_Interface.Close_All_Flash_Sockets
         _close_All_Flash_Sockets(close_server)
     End Sub
 
-    Public Function Get_Socket_IP(ByVal soc As Socket, Optional ByVal add_port As Boolean = False) As String
+    Public Function Get_Socket_IP(ByVal soc As Socket, Optional ByVal add_port As Boolean = False) As String Implements Socket_Connection_Interface.Get_Socket_IP
         Return _get_Socket_IP(soc, add_port)
     End Function
 
-    Public Function get_Soc_by_IP(ByVal ip_port As String) As Socket
+    Public Function get_Soc_by_IP(ByVal ip_port As String) As Socket Implements Socket_Connection_Interface.get_Soc_by_IP
         Return _get_Soc_by_IP(ip_port)
     End Function
 
-    Public Sub close_Socket(ByVal soc As Socket)
+    Public Sub close_Socket(ByVal soc As Socket) Implements Socket_Connection_Interface.close_Socket
         _close_Socket(soc)
     End Sub
 
-    Public Sub wait_for_next_Flash_data(ByVal ip_port As String)
+    Public Sub wait_for_next_Flash_data(ByVal ip_port As String) Implements Socket_Connection_Interface.wait_for_next_Flash_data
         _wait_for_next_Flash_data(ip_port)
     End Sub
 
-    Public Sub Close_Flash_Connection(ByVal site As String, ByVal ip_port As String)
+    Public Sub Close_Flash_Connection(ByVal site As String, ByVal ip_port As String) Implements Socket_Connection_Interface.Close_Flash_Connection
         Dim soc As Socket = _get_Soc_by_IP(ip_port)
         If soc IsNot Nothing Then
             _close_Socket(soc)
@@ -347,7 +347,7 @@ Partial Public Class Router_Socket_Server
     ''''''''
     ' Internal
     ''''''''
-    Public Sub broadcast_Flash_Message(ByVal Site As String, ByVal msg As String)
+    Public Sub broadcast_Flash_Message(ByVal Site As String, ByVal msg As String) Implements Socket_Connection_Interface.broadcast_Flash_Message
         Dim mrc As Manager_Router_Connection = get_mrc_by_Site(Site)
         _broadcast_Flash_Message(msg, mrc.manager_router_channel_socket)
     End Sub
