@@ -46,4 +46,28 @@ Module Helpers
     Public Function Read_Message(ByVal c As TcpClient) As String
         Return Text.Encoding.UTF8.GetString(Read_Until_Zero(c)).TrimEnd(Chr(0))
     End Function
+    ''' <summary>Makes the window on a UI thread of its own and runs it as the program does; gives it once shown.</summary>
+    Public Function Run_Window(Of T As Form)(ByVal make As Func(Of T)) As T
+        Dim form As T = Nothing
+        Dim shown As New Threading.ManualResetEventSlim()
+        Dim ui As New Threading.Thread(Sub()
+                                           form = make()
+                                           AddHandler form.Shown, Sub() shown.Set()
+                                           Application.Run(form)
+                                       End Sub)
+        ui.SetApartmentState(Threading.ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        Assert.True(shown.Wait(20000))
+        Return form
+    End Function
+
+    ''' <summary>
+    ''' Closes the window as its close button does. Mono's message loop on a thread of its own may
+    ''' stay waiting once its window has gone, so the closed window is what is waited for.
+    ''' </summary>
+    Public Sub Close_Window(ByVal form As Form)
+        If Not form.IsDisposed Then form.BeginInvoke(New Action(AddressOf form.Close))
+        Assert.True(Wait_For(Function() form.IsDisposed))
+    End Sub
 End Module

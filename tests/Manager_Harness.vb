@@ -52,8 +52,6 @@ Public Class Manager_Harness
     Public form As Manager_Main_Form
     Public ws As FB_WS_Stand_In.Service
     Public flash_port As Integer = Free_Port(), asp_port As Integer = Free_Port(), ws_port As Integer = Free_Port()
-    Private ui As Threading.Thread
-    Private shown As New Threading.ManualResetEventSlim()
 
     Sub New(Optional ByVal mode As String = "Server_Mode", Optional ByVal router_port As Integer = 0, Optional ByVal start_ws As Boolean = True)
         ' The program takes its first argument as the account; here that is the test host's.
@@ -66,14 +64,7 @@ Public Class Manager_Harness
         Manager_Main_Form.ht_by_ip_port.Clear()
         ws = New FB_WS_Stand_In.Service(ws_port)
         If start_ws Then ws.Start()
-        ui = New Threading.Thread(Sub()
-                                      form = New Manager_Main_Form()
-                                      AddHandler form.Shown, Sub() shown.Set()
-                                      Application.Run(form)
-                                  End Sub)
-        ui.SetApartmentState(Threading.ApartmentState.STA)
-        ui.Start()
-        Assert.True(shown.Wait(20000))
+        form = Run_Window(Function() New Manager_Main_Form())
     End Sub
 
     Public Function On_UI(Of T)(ByVal f As Func(Of T)) As T
@@ -144,12 +135,11 @@ Public Class Manager_Harness
     End Function
 
     Public Sub Close()
-        If Not form.IsDisposed Then form.BeginInvoke(New Action(AddressOf form.Close))
-        Assert.True(ui.Join(20000))
+        Close_Window(form)
     End Sub
 
     Public Overrides Sub Dispose()
-        If ui.IsAlive Then Close()
+        Close()
         ws.Stop()
         MyBase.Dispose()
     End Sub

@@ -6,20 +6,11 @@ Public Class Router_Harness
 
     Public form As FB_Router_Form
     Public flash_port As Integer = Free_Port(), asp_port As Integer = Free_Port()
-    Private ui As Threading.Thread
 
     Sub New()
         Global.FB_Router.My.MySettings.Default("FLASH_TCP_LISTEN_PORT") = flash_port
         Global.FB_Router.My.MySettings.Default("ASP_TCP_LISTEN_PORT") = asp_port
-        Dim shown As New Threading.ManualResetEventSlim()
-        ui = New Threading.Thread(Sub()
-                                      form = New FB_Router_Form()
-                                      AddHandler form.Shown, Sub() shown.Set()
-                                      Application.Run(form)
-                                  End Sub)
-        ui.SetApartmentState(Threading.ApartmentState.STA)
-        ui.Start()
-        Assert.True(shown.Wait(20000))
+        form = Run_Window(Function() New FB_Router_Form())
     End Sub
 
     Public Function Wait_Log(ByVal text As String) As Boolean
@@ -32,8 +23,7 @@ Public Class Router_Harness
     End Function
 
     Public Overrides Sub Dispose()
-        form.BeginInvoke(New Action(AddressOf form.Close))
-        Assert.True(ui.Join(20000))
+        Close_Window(form)
         MyBase.Dispose()
     End Sub
 End Class

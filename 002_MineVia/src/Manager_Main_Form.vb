@@ -19,8 +19,8 @@ Public Class Manager_Main_Form
         Shutting_Down = True
         Utils.ShowMessageBoxAtPointer("התקשורת עם הנתב נותקה" & vbNewLine & _
         "נא לברר ולהריץ שוב")
-        ' On a socket or web thread: only on the UI thread does Exit end its message loop.
-        Me.Invoke(New MethodInvoker(AddressOf Application.Exit))
+        ' On a socket or web thread: closing the main window on its UI thread ends the program
+        Me.Invoke(New MethodInvoker(AddressOf Me.Close))
         Shutting_Down = True
     End Sub
 
@@ -213,8 +213,8 @@ Public Class Manager_Main_Form
             Utils.ShowMessageBoxAtPointer("איתחול מול שרת ה-Web נכשל" & vbNewLine & _
             "נא לבדוק תקינות קובץ ini" & vbNewLine & _
             "ולהפעיל שוב")
-            ' On a socket or web thread: only on the UI thread does Exit end its message loop.
-            Me.Invoke(New MethodInvoker(AddressOf Application.Exit))
+            ' On a socket or web thread: closing the main window on its UI thread ends the program
+            Me.Invoke(New MethodInvoker(AddressOf Me.Close))
         End Try
         MyPrint(Nothing, "Success call to WebService: Report_on_Manager_Start.", False, False, True)
     End Sub
