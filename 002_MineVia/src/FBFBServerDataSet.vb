@@ -6,6 +6,8 @@ Public Class FBFBServerDataSet
     Inherits DataSet
 
     Public ReadOnly tblMessages As DataTable = Tables.Add("tblMessages")
+    ''' <summary>tblMessages' columns beside its key, all text.</summary>
+    Friend Shared ReadOnly Text_Columns As String() = {"Text", "Title", "Type", "params"}
 
     Public Sub New()
         With tblMessages.Columns.Add("ID", GetType(Integer))
@@ -14,7 +16,7 @@ Public Class FBFBServerDataSet
             .AutoIncrementSeed = -1
             .AutoIncrementStep = -1
         End With
-        For Each name As String In {"Text", "Title", "Type", "params"}
+        For Each name As String In Text_Columns
             tblMessages.Columns.Add(name, GetType(String)).DefaultValue = ""
         Next
         tblMessages.PrimaryKey = {tblMessages.Columns("ID")}
@@ -49,23 +51,21 @@ Namespace FBFBServerDataSetTableAdapters
             For Each row As DataRow In table.Rows
                 Dim command = Nickname_DB.get_new_command()
                 Select Case row.RowState
-                    Case DataRowState.Added
-                        command.CommandText = "INSERT INTO tblMessages ([Text], Title, [Type], params) VALUES (?, ?, ?, ?)"
-                    Case DataRowState.Modified
-                        command.CommandText = "UPDATE tblMessages SET [Text] = ?, Title = ?, [Type] = ?, params = ? WHERE ID = ?"
                     Case DataRowState.Deleted
                         command.CommandText = "DELETE FROM tblMessages WHERE ID = ?"
                         command.Parameters.AddWithValue("?", row("ID", DataRowVersion.Original))
+                    Case DataRowState.Added, DataRowState.Modified
+                        command.CommandText = If(row.RowState = DataRowState.Added, _
+                            "INSERT INTO tblMessages ([Text], Title, [Type], params) VALUES (?, ?, ?, ?)", _
+                            "UPDATE tblMessages SET [Text] = ?, Title = ?, [Type] = ?, params = ? WHERE ID = ?")
+                        ' The database's text columns take no nulls.
+                        For Each name As String In FBFBServerDataSet.Text_Columns
+                            command.Parameters.AddWithValue("?", If(IsDBNull(row(name)), "", row(name)))
+                        Next
+                        If row.RowState = DataRowState.Modified Then command.Parameters.AddWithValue("?", row("ID"))
                     Case Else
                         Continue For
                 End Select
-                If row.RowState <> DataRowState.Deleted Then
-                    ' The database's text columns take no nulls.
-                    For Each name As String In {"Text", "Title", "Type", "params"}
-                        command.Parameters.AddWithValue("?", If(IsDBNull(row(name)), "", row(name)))
-                    Next
-                    If row.RowState = DataRowState.Modified Then command.Parameters.AddWithValue("?", row("ID"))
-                End If
                 n += command.ExecuteNonQuery()
                 If row.RowState = DataRowState.Added Then
                     command = Nickname_DB.get_new_command()
