@@ -50,8 +50,15 @@ Module Helpers
     Public Function Run_Window(Of T As Form)(ByVal make As Func(Of T)) As T
         Dim form As T = Nothing
         Dim shown As New Threading.ManualResetEventSlim()
+        Dim failed As Exception = Nothing
         Dim ui As New Threading.Thread(Sub()
-                                           form = make()
+                                           Try
+                                               form = make()
+                                           Catch ex As Exception
+                                               failed = ex
+                                               shown.Set()
+                                               Return
+                                           End Try
                                            AddHandler form.Shown, Sub() shown.Set()
                                            Application.Run(form)
                                        End Sub)
@@ -59,6 +66,7 @@ Module Helpers
         ui.IsBackground = True
         ui.Start()
         Assert.True(shown.Wait(20000))
+        If failed IsNot Nothing Then Throw New Exception("The window could not be made", failed)
         Return form
     End Function
 
