@@ -2,12 +2,23 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Module Helpers
+    Private last_port As Integer = New Random().Next(20000, 30000)
+
+    ''' <summary>
+    ''' A port that is free now, below the range the system hands to outgoing connections, so that
+    ''' no connection made meanwhile takes it before the program listens on it.
+    ''' </summary>
     Public Function Free_Port() As Integer
-        Dim l As New TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Return port
+        Do
+            last_port += 1
+            Dim l As New TcpListener(Net.IPAddress.Any, last_port)
+            Try
+                l.Start()
+                l.Stop()
+                Return last_port
+            Catch ex As SocketException
+            End Try
+        Loop
     End Function
 
     ''' <summary>Waits up to 5 s for the condition.</summary>
@@ -46,34 +57,57 @@ Module Helpers
     Public Function Read_Message(ByVal c As TcpClient) As String
         Return Text.Encoding.UTF8.GetString(Read_Until_Zero(c)).TrimEnd(Chr(0))
     End Function
-    ''' <summary>Makes the window on a UI thread of its own and runs it as the program does; gives it once shown.</summary>
-    Public Function Run_Window(Of T As Form)(ByVal make As Func(Of T)) As T
-        Dim form As T = Nothing
-        Dim shown As New Threading.ManualResetEventSlim()
-        Dim failed As Exception = Nothing
-        Dim ui As New Threading.Thread(Sub()
-                                           Try
-                                               form = make()
-                                           Catch ex As Exception
-                                               failed = ex
-                                               shown.Set()
-                                               Return
-                                           End Try
-                                           AddHandler form.Shown, Sub() shown.Set()
-                                           Application.Run(form)
-                                       End Sub)
-        ui.SetApartmentState(Threading.ApartmentState.STA)
-        ui.IsBackground = True
-        ui.Start()
-        Assert.True(shown.Wait(20000))
-        If failed IsNot Nothing Then Throw New Exception("The window could not be made", failed)
-        Return form
+
+    <Runtime.InteropServices.DllImport("libX11")>
+    Private Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
     End Function
 
     ''' <summary>
-    ''' Closes the window as its close button does. Mono's message loop on a thread of its own may
-    ''' stay waiting once its window has gone, so the closed window is what is waited for.
+    ''' The one UI thread of the test process. Mono's windows open the display once per process, so
+    ''' the thread starts once the display answers; and Mono's message loops on several threads can
+    ''' sleep through an Invoke, so every window runs here, with a timer that keeps the loop awake.
     ''' </summary>
+    Private ReadOnly ui As New Lazy(Of Control)(AddressOf Start_UI)
+
+    Private Function Start_UI() As Control
+        For n As Integer = 1 To 100
+            If XOpenDisplay(IntPtr.Zero) <> IntPtr.Zero Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
+        Dim c As Control = Nothing, failed As Exception = Nothing
+        Dim ready As New Threading.ManualResetEventSlim()
+        Dim t As New Threading.Thread(Sub()
+                                          Try
+                                              c = New Control()
+                                              c.CreateControl()
+                                          Catch ex As Exception
+                                              failed = ex
+                                              ready.Set()
+                                              Return
+                                          End Try
+                                          Dim awake As New Timer With {.Interval = 50, .Enabled = True}
+                                          ready.Set()
+                                          Application.Run()
+                                      End Sub)
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        ready.Wait()
+        If failed IsNot Nothing Then Throw New Exception("No window can be made", failed)
+        Return c
+    End Function
+
+    ''' <summary>Makes the window on the UI thread and shows it there; gives it once shown.</summary>
+    Public Function Run_Window(Of T As Form)(ByVal make As Func(Of T)) As T
+        Dim shown As New Threading.ManualResetEventSlim()
+        Dim form As T = ui.Value.Invoke(make)
+        AddHandler form.Shown, Sub() shown.Set()
+        ui.Value.BeginInvoke(New Action(AddressOf form.Show))
+        Assert.True(shown.Wait(20000))
+        Return form
+    End Function
+
+    ''' <summary>Closes the window as its close button does, and waits for it to be gone.</summary>
     Public Sub Close_Window(ByVal form As Form)
         If Not form.IsDisposed Then form.BeginInvoke(New Action(AddressOf form.Close))
         Assert.True(Wait_For(Function() form.IsDisposed))
