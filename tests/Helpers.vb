@@ -68,6 +68,7 @@ Module Helpers
     ''' sleep through an Invoke, so every window runs here, with a timer that keeps the loop awake.
     ''' </summary>
     Private ReadOnly ui As New Lazy(Of Control)(AddressOf Start_UI)
+    Private ui_error As Exception
 
     Private Function Start_UI() As Control
         For n As Integer = 1 To 100
@@ -86,6 +87,7 @@ Module Helpers
                                               Return
                                           End Try
                                           Dim awake As New Timer With {.Interval = 50, .Enabled = True}
+                                          AddHandler Application.ThreadException, Sub(o, e) ui_error = e.Exception
                                           ready.Set()
                                           Application.Run()
                                       End Sub)
@@ -107,9 +109,15 @@ Module Helpers
         Return form
     End Function
 
-    ''' <summary>Closes the window as its close button does, and waits for it to be gone.</summary>
+    ''' <summary>
+    ''' Closes the window as its close button does, and waits for it to be gone. What the window's
+    ''' code threw on the UI thread meanwhile fails the test.
+    ''' </summary>
     Public Sub Close_Window(ByVal form As Form)
         If Not form.IsDisposed Then form.BeginInvoke(New Action(AddressOf form.Close))
-        Assert.True(Wait_For(Function() form.IsDisposed))
+        Dim closed As Boolean = Wait_For(Function() form.IsDisposed)
+        Dim failed As Exception = Threading.Interlocked.Exchange(ui_error, Nothing)
+        If failed IsNot Nothing Then Throw New Exception("The window's code failed", failed)
+        Assert.True(closed)
     End Sub
 End Module

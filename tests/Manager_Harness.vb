@@ -8,7 +8,7 @@ Public Class Run_Folder
     Implements IDisposable
 
     Public dir As String = Path.Combine(Path.GetTempPath(), "minevia-" & Guid.NewGuid().ToString("N"))
-    Protected src As String = Path.Combine(AppContext.BaseDirectory, "../../../../002_MineVia/src")
+    Protected src As String = Path.Combine(Path.GetDirectoryName(GetType(Run_Folder).Assembly.Location), "../../../../002_MineVia/src")
     Private Shared ReadOnly old_dir As String = Directory.GetCurrentDirectory()
 
     Shared Sub New()
@@ -44,7 +44,7 @@ End Class
 
 ''' <summary>
 ''' Runs MineVia's main window as the program does: from a Run_Folder that also holds the ini and
-''' the icon, on a UI thread of its own, beside the web service stand-in.
+''' the icon, on the tests' UI thread, beside the web service stand-in.
 ''' </summary>
 Public Class Manager_Harness
     Inherits Run_Folder
@@ -121,14 +121,14 @@ Public Class Manager_Harness
         Dim box As Form = Message_Box()
         If box Is Nothing Then Return False
         box.Invoke(New Action(AddressOf box.Close))
-        Return True
+        Return Wait_For(Function() form.Enabled)
     End Function
 
-    ''' <summary>The message box the program shows from any thread, once it is open.</summary>
+    ''' <summary>The message box the program shows from any thread, once it is open and modal.</summary>
     Public Function Message_Box() As Form
         Dim box As Form = Nothing
         Wait_For(Function()
-                     box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name.Contains("MessageBox"))
+                     box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name.Contains("MessageBox") AndAlso f.Visible AndAlso f.Modal)
                      Return box IsNot Nothing
                  End Function)
         Return box

@@ -1,6 +1,6 @@
 Imports FB_Router
 
-''' <summary>Runs the router's window as the program does, on a UI thread of its own, at free ports.</summary>
+''' <summary>Runs the router's window as the program does, on the tests' UI thread, at free ports.</summary>
 Public Class Router_Harness
     Inherits Run_Folder
 

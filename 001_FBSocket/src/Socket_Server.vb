@@ -280,8 +280,9 @@ Public Class Socket_Server
         End If
         Dim sl As New System.Collections.Generic.List(Of Socket)
         ' The keys are copied first because _close_Socket removes entries, and removing from a
-        ' Hashtable during enumeration throws.
-        For Each s As Socket In Server_Sockets_ht.Keys
+        ' Hashtable during enumeration throws. A visitor leaving meanwhile removes one too, so they
+        ' are read from a clone.
+        For Each s As Socket In CType(Server_Sockets_ht.Clone(), Hashtable).Keys
             sl.Add(s)
         Next
         Try
