@@ -65,6 +65,9 @@ Public Class Manager_Harness
         ws = New FB_WS_Stand_In.Service(ws_port)
         If start_ws Then ws.Start()
         form = Run_Window(Function() New Manager_Main_Form())
+        ' The start report runs on a thread of its own; a test that ends before it would stop the
+        ' stand-in under it.
+        If start_ws Then Assert.True(Wait_Log("Success call to WebService: Report_on_Manager_Start."))
     End Sub
 
     Public Function On_UI(Of T)(ByVal f As Func(Of T)) As T
