@@ -38,7 +38,14 @@ Public Class Run_Folder
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         Directory.SetCurrentDirectory(old_dir)
-        Directory.Delete(dir, True)
+        ' A window that is closing may still write its log here meanwhile.
+        Wait_For(Function()
+                     Try
+                         Directory.Delete(dir, True)
+                     Catch ex As IOException
+                     End Try
+                     Return Not Directory.Exists(dir)
+                 End Function)
     End Sub
 End Class
 
