@@ -165,9 +165,13 @@ Public Class Manager_Database_Jobs_Tests
         m.Click(m.form.MsgListSelectButton)
         Dim cmsf As CustomMsgSelectForm = m.form.cmsf
         Dim grid As DataGridView = cmsf.TblMessagesDataGridView
+        ' A click as the grid gets it from the mouse, at the middle of the row's header.
         Dim header_click = Sub(row As Integer, button As MouseButtons)
-                               m.On_UI(Sub() GetType(DataGridView).GetMethod("OnRowHeaderMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                                   .Invoke(grid, {New DataGridViewCellMouseEventArgs(-1, row, 0, 0, New MouseEventArgs(button, 1, 0, 0, 0))}))
+                               m.On_UI(Sub()
+                                           Dim r As Rectangle = grid.GetRowDisplayRectangle(row, False)
+                                           GetType(DataGridView).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                                               .Invoke(grid, {New MouseEventArgs(button, 1, grid.RowHeadersWidth \ 2, r.Y + r.Height \ 2, 0)})
+                                       End Sub)
                            End Sub
         header_click(0, MouseButtons.Left)
         Assert.Equal("<Server_Message Type=""2"" Op=""Operation.Message"" Text=""Hi there""  />", Read_Message(c))

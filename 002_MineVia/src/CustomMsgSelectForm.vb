@@ -114,4 +114,12 @@ Public Class CustomMsgSelectForm
 
     End Sub
 
+    ' Mono's grid never raises RowHeaderMouseClick: there a click on a row header is handed on here.
+    Private Sub TblMessagesDataGridView_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TblMessagesDataGridView.MouseClick
+        Dim hit As DataGridView.HitTestInfo = TblMessagesDataGridView.HitTest(e.X, e.Y)
+        If hit.Type = DataGridViewHitTestType.RowHeader AndAlso System.Type.GetType("Mono.Runtime") IsNot Nothing Then
+            TblMessagesDataGridView_CellContentClick(sender, New DataGridViewCellMouseEventArgs(-1, hit.RowIndex, e.X, e.Y, e))
+        End If
+    End Sub
+
 End Class
