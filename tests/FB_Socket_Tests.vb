@@ -57,12 +57,14 @@ Public Class Recording_Client
     Implements GUI_Interface, Client_Interface
 
     Public Messages As New ConcurrentQueue(Of String)
+    Public Terminated As Integer
     Public Sub MyPrint(ByVal ip_port As String, ByVal text As String, ByVal do_play As Boolean, ByVal is_first_line As Boolean, ByVal has_critic_data As Boolean) Implements GUI_Interface.MyPrint
     End Sub
     Public Sub New_Message_Received(ByVal ip_port As String, ByVal msg As String) Implements Client_Interface.New_Message_Received
         Messages.Enqueue(msg)
     End Sub
     Public Sub Connection_Terminated() Implements Client_Interface.Connection_Terminated
+        Threading.Interlocked.Increment(Terminated)
     End Sub
 End Class
 
@@ -105,6 +107,23 @@ Public Class Socket_Server_Tests
         Assert.Equal("<all/>", Read_Message(b))
         s._send_a_Message(a_soc, "<only_a/>")
         Assert.Equal("<only_a/>", Read_Message(a))
+        ' A visitor that connects while a long broadcast to visitors who read nothing runs.
+        For n As Integer = 1 To 8
+            Visitor()
+        Next
+        Dim err As Exception = Nothing
+        Dim t As New Threading.Thread(Sub()
+                                          Try
+                                              s._broadcast_Flash_Message(New String("x"c, 20000000))
+                                          Catch ex As Exception
+                                              err = ex
+                                          End Try
+                                      End Sub)
+        t.Start()
+        Threading.Thread.Sleep(100)
+        Visitor()
+        t.Join()
+        Assert.Null(err)
     End Sub
 
     <Fact>
@@ -154,6 +173,10 @@ Public Class Socket_Client_Tests
                 Assert.True(Wait_For(Function() r.Messages.Count = 2))
                 Assert.Equal({"<ROUTER_Message Type=""A"" />", "<ROUTER_Message Type=""B""><Text_Message Text=""x"" /></ROUTER_Message>"}, r.Messages.ToArray())
             End Using
+            ' The router closed the connection: terminated once, no read armed again.
+            Assert.True(Wait_For(Function() r.Terminated > 0))
+            Threading.Thread.Sleep(300)
+            Assert.Equal(1, r.Terminated)
         Finally
             client.Close()
             router.Stop()

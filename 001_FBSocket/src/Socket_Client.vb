@@ -84,10 +84,14 @@ Public Class Socket_Client
         End Try
 
         Dim returnBuffer As Byte() = CType(ar.AsyncState, Byte())
-        Dim recString As String = Text.Encoding.UTF8.GetString(returnBuffer, 0, CInt(nBytes))
-        ' Zero bytes read means the router closed the connection.
+        ' The decoder keeps the first bytes of a character split across two reads.
+        Dim recChars(utf8_decoder.GetCharCount(returnBuffer, 0, CInt(nBytes)) - 1) As Char
+        utf8_decoder.GetChars(returnBuffer, 0, CInt(nBytes), recChars, 0)
+        Dim recString As String = New String(recChars)
+        ' Zero bytes read means the router closed the connection, so no further read is armed.
         If nBytes = 0 Then
             cb.Connection_Terminated()
+            Exit Sub
         ElseIf Str(0) = Chr(0) Then
         Else
             ' Prepends the unparsed tail of the previous read, so a message split across two reads
@@ -129,6 +133,7 @@ Public Class Socket_Client
     End Sub
 
     Private Last_broken_msg As String = ""
+    Private utf8_decoder As Text.Decoder = Text.Encoding.UTF8.GetDecoder()
 
     Public Sub Send_Message(ByVal msg As String)
         ' Unlike the server side, no null terminator is appended. Errors are ignored, so sends

@@ -45,6 +45,7 @@ Public Class Socket_Server
         Try
             s.Bind(New IPEndPoint(IPAddress.Any, port))
         Catch ex As Exception
+            s.Close()
             Return "נראה שאפליקציה דומה רצה כבר" & vbCrLf & "נא לסגור ולהריץ שוב"
         End Try
         ' Backlog of 4 pending connections. Each listener then arms exactly one accept, and each
@@ -68,10 +69,14 @@ Public Class Socket_Server
     Private Sub on_Flash_Client_Connect(ByVal asyn As IAsyncResult)
         Dim s As Socket
         Try
-            ' EndAccept throws once the listener has been closed. Exiting here without calling
-            ' BeginAccept stops all further accepts.
+            ' EndAccept throws once the listener has been closed, or for one client whose
+            ' connection failed; the accept is armed again, which a closed listener refuses.
             s = Flash_TCP_Server_Socket.EndAccept(asyn)
         Catch ex As Exception
+            Try
+                Flash_TCP_Server_Socket.BeginAccept(New AsyncCallback(AddressOf on_Flash_Client_Connect), Nothing)
+            Catch
+            End Try
             Exit Sub
         End Try
 
@@ -160,6 +165,11 @@ Public Class Socket_Server
             Asp_TCP_Server_Socket.BeginAccept(New AsyncCallback(AddressOf on_Asp_Client_Connect), Nothing)
 
         Catch ex As Exception
+            ' One client's failure arms the accept again; a closed listener refuses it.
+            Try
+                Asp_TCP_Server_Socket.BeginAccept(New AsyncCallback(AddressOf on_Asp_Client_Connect), Nothing)
+            Catch
+            End Try
         End Try
     End Sub
 
@@ -184,12 +194,12 @@ Public Class Socket_Server
     Public Sub CloseServer(ByVal soc As Socket)
         soc.Shutdown(SocketShutdown.Both)
         soc.BeginDisconnect(True, New AsyncCallback(AddressOf CloseSocketCallback), soc)
-        soc.Close()
     End Sub
 
     Private Sub CloseSocketCallback(ByVal ar As IAsyncResult)
         Dim s As Socket = CType(ar.AsyncState, Socket)
         s.EndDisconnect(ar)
+        s.Close()
     End Sub
 
     Private Sub _wait_for_next_Asp_data(ByVal soc As Socket)
@@ -269,7 +279,7 @@ Public Class Socket_Server
 
     Public Sub _close_Flash_Socket(ByVal ip_port)
         Try
-            _get_Soc_by_IP(ip_port).Close()
+            _close_Socket(_get_Soc_by_IP(ip_port))
         Catch ex As Exception
         End Try
     End Sub
@@ -319,7 +329,7 @@ Public Class Socket_Server
     ''' <summary>Send a message to all Flash Users, except for one that we might know already has it.</summary>
     ''' <param name="skip_soc">Send to everyone except this one. can be nothing for all </param>
     Public Sub _broadcast_Flash_Message(ByVal msg As String, Optional ByVal skip_soc As Socket = Nothing)
-        For Each soc As Socket In Server_Sockets_ht.Keys
+        For Each soc As Socket In CType(Server_Sockets_ht.Clone(), Hashtable).Keys
             If soc Is skip_soc Then Continue For
             ' Failures are caught inside _send_a_Message, so one broken client does not stop the
             ' others from receiving the broadcast.
@@ -331,7 +341,8 @@ Public Class Socket_Server
 #Region "hash tables of connections"
 
 
-    Public Server_Sockets_ht As New Hashtable
+    ' Synchronized: sockets are added on the accept thread and removed on receive threads.
+    Public Server_Sockets_ht As Hashtable = Hashtable.Synchronized(New Hashtable)
 
 
 
