@@ -21,6 +21,10 @@ Public Class Nickname_DB_Tests
         Assert.Equal({"0||F1|1|False"}, Locations())
         Nickname_DB.handle_Received_Cookie(IP, "", "F1", Nothing)
         Assert.Equal({"0||F1|2|False"}, Locations())
+        ' Visitors known by their asp cookie alone leave each other's rows active.
+        Nickname_DB.handle_Received_Cookie(IP, "A1", "", Nothing)
+        Nickname_DB.handle_Received_Cookie(IP, "A2", "", Nothing)
+        Assert.Equal({"0||F1|2|False", "0|A1||1|False", "0|A2||1|False"}, Locations())
     End Sub
 
     <Fact>
@@ -36,11 +40,19 @@ Public Class Nickname_DB_Tests
         Assert.Single(db.Query("SELECT * FROM tblUsers", "ID"))
         Assert.Equal("Dana", New Nickname_DB().get_Nickname_by_flash_cookie("F2"))
         Assert.Equal("Dana", Nickname_DB.get_Nickname_by_asp_cookie("A1"))
-        Assert.Equal("Dana", Nickname_DB.get_Nickname_by_Cookie("A9", "F1"))
+        Dim by_asp As Integer, by_flash As Integer
+        Assert.Equal("Dana", Nickname_DB.get_Nickname_by_Cookie("A1", "F9", by_asp))
+        Assert.Equal("Dana", Nickname_DB.get_Nickname_by_Cookie("A9", "F1", by_flash))
+        Assert.Equal({1, 1}, {by_asp, by_flash})
         Assert.Equal("A1", Nickname_DB.get_asp_cookie_by_flash_cookie("F1"))
         Assert.Equal("F1", Nickname_DB.get_flash_cookie_by_asp_cookie("A1"))
         Assert.False(Nickname_DB.Is_Male_by_Nickname("Dana"))
         Assert.Null(New Nickname_DB().get_Nickname_by_flash_cookie("F9"))
+        ' Named by its asp cookie alone, beside another visitor with no flash cookie.
+        Nickname_DB.handle_Received_Cookie(IP, "A3", "", Nothing)
+        Nickname_DB.handle_Received_Cookie(IP, "A4", "", Nothing)
+        Nickname_DB.assign_Nickname("Noa", IP & ":5002", "A3", Nothing)
+        Assert.Equal({"1|A1|F1|1|False", "1||F2|1|False", "2|A3||1|False", "0|A4||1|False"}, Locations())
     End Sub
 
     <Fact>
@@ -125,10 +137,14 @@ Public Class Manager_Database_Jobs_Tests
 
     <Fact>
     Public Sub Asp_Messages_Reach_The_Visitor_Identified_By_Its_Cookies()
-        Dim key As String = Nothing
+        Dim key As String = Nothing, other As String = Nothing
         Dim c As TcpClient = Cookie_Visitor(key, "F1")
         Read_Message(c)
         Dim ti As Tab_Info = m.Tab(key)
+        ' A click under a cookie that no visitor holds is no visitor's, not that of one with no cookie.
+        m.Visitor(other)
+        m.Asp("<X IP=""127.0.0.1"" Site=""s"" OpType=""1"" Cookie_Id=""A9"" Link=""about.html"" Args=""""/>")
+        Assert.True(m.Wait_Log("RxClick from 127.0.0.1: about.html"))
         m.Asp("<X IP=""127.0.0.1"" Site=""s"" OpType=""1"" Cookie_Id=""A1"" Link=""Flash_Cookie"" Args=""F1""/>")
         Assert.True(Wait_For(Function() ti.asp_cookie = "A1"))
         m.Asp("<X IP=""127.0.0.1"" Site=""s"" OpType=""1"" Cookie_Id=""A1"" Link=""products.html"" Args=""id=7""/>")
@@ -158,7 +174,7 @@ Public Class Manager_Database_Jobs_Tests
     <Fact>
     Public Sub Msg_Select_Sends_A_Row_By_Its_Type_Copies_It_And_Saves_Edits()
         Add_Messages({"Hi there", "hi", "Msg_Blue", ""}, {"Which?", "q", "Q_Combo", "Yes; No"}, _
-                     {"page.html", "go", "Link", "_top"}, {"alert", "showTitle", "Cmd", "x"})
+                     {"page.html", "go", "Link", "_top"}, {"alert", "showTitle", "Cmd", "x"}, {"odd", "x", "", ""})
         Dim key As String = Nothing
         Dim c As TcpClient = m.Visitor(key)
         m.On_UI(Sub() m.form.MainTabControl.SelectedTab = m.Tab(key).tab)
@@ -181,6 +197,11 @@ Public Class Manager_Database_Jobs_Tests
         Assert.Equal("<Server_Message Type=""3"" linkType = ""Page"" Link=""page.html"" Target=""_top"" />", Read_Message(c))
         header_click(3, MouseButtons.Left)
         Assert.Equal("<Server_Message Type=""5"" cmdType = ""javascript"" cmd = ""parent.showTitle"" cmdArgs = ""x""  />", Read_Message(c))
+        ' A row with no Type, which the operator is told of.
+        m.form.BeginInvoke(New Action(Sub() header_click(4, MouseButtons.Left)))
+        Dim box As Form = m.Message_Box()
+        Assert.NotNull(box)
+        box.Invoke(New Action(AddressOf box.Close))
         header_click(0, MouseButtons.Right)
         Assert.Equal("Hi there", m.On_UI(Function() m.form.InputTextBox.Text))
         m.On_UI(Sub()
@@ -192,7 +213,7 @@ Public Class Manager_Database_Jobs_Tests
                     cmsf.Close()
                 End Sub)
         m.Click(m.form.MsgListSelectButton)
-        Assert.Equal({"Hello there", "Which?", "page.html", "alert", "Bye"}, _
+        Assert.Equal({"Hello there", "Which?", "page.html", "alert", "odd", "Bye"}, _
                      m.On_UI(Function() m.form.cmsf.FBFBServerDataSet.tblMessages.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Text"))).ToArray()))
     End Sub
 End Class

@@ -31,8 +31,9 @@ Public Class Manager_Server_Mode_Tests
         Next
         c.Close()
         Assert.True(Wait_For(Function() ti.closed))
-        ' An unnamed visitor is named by its address, which holds zeros here.
+        ' An unnamed visitor is named by its address, which holds zeros here; dots alone are none.
         Assert.True(m.Wait_Log("Client Disconnected from " & key))
+        Assert.False(Utils.Is_IP("..."))
     End Sub
 
     <Fact>
@@ -42,6 +43,8 @@ Public Class Manager_Server_Mode_Tests
         m.On_UI(Sub() m.form.MainTabControl.SelectedTab = m.Tab(kb).tab)
         m.Click(m.form.SendButton, "hello")
         Assert.Equal("<Server_Message Type=""1"" Op=""hello"" />", Read_Message(b))
+        m.Click(m.form.LinkUpButton, "page.html")
+        Assert.Equal("<Server_Message Type=""3"" linkType = ""Page"" Link=""page.html"" Target="""" />", Read_Message(b))
         m.On_UI(Sub() m.form.ToComboBox.SelectedIndex = 0)
         m.Click(m.form.SendButton, "all")
         Assert.Equal("<Server_Message Type=""1"" Op=""all"" />", Read_Message(a))

@@ -70,6 +70,21 @@ Public Class Router_Tests
             m.On_UI(Sub() m.form.ToComboBox.SelectedIndex = 0)
             m.Click(m.form.SendButton, "all")
             Assert.Equal("<Server_Message Type=""1"" Op=""all"" />", Read_Message(v))
+            ' The operator closes the visitor's tab, answering Yes; the visitor still writes, and the
+            ' manager still hears the router.
+            m.form.BeginInvoke(New Action(Sub()
+                                              Dim tr As Rectangle = m.form.MainTabControl.GetTabRect(m.form.MainTabControl.TabPages.IndexOf(ti.tab))
+                                              GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                                                  .Invoke(m.form.MainTabControl, {New MouseEventArgs(MouseButtons.Right, 1, tr.X + 5, tr.Y + 5, 0)})
+                                          End Sub))
+            Dim box As Form = m.Message_Box()
+            box.Invoke(New Action(Sub() box.Controls.OfType(Of Button).First(Function(b) b.Text = "Yes").PerformClick()))
+            Assert.True(Wait_For(Function() ti.closed))
+            Send(v, "<Text_Message Site=""" & Site(m) & """ Text=""still here""/>" & Chr(0))
+            Using w As TcpClient = Connect(r.flash_port)
+                Send(w, "<This_Is_Client_Connection Site=""" & Site(m) & """/>" & Chr(0))
+                Assert.Equal("<Server_Message Type=""2"" Op=""You_Are_Connected"" />", Read_Message(w))
+            End Using
             v.Close()
             Assert.True(Wait_For(Function() ti.closed))
             Assert.True(r.Counts_Are(1, 0))

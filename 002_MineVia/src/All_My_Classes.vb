@@ -59,6 +59,7 @@ Public Class Nickname_DB
 
             db_Is_Male = reader.Item("Is_Male")
         End If
+        reader.Close()
 
         Return db_Is_Male
     End Function
@@ -75,9 +76,11 @@ Public Class Nickname_DB
         If reader.HasRows Then
             reader.Read()
             Dim asp_cookie = reader.Item("asp_cookie")
+            reader.Close()
 
             Return asp_cookie
         End If
+        reader.Close()
 
         Return Nothing
     End Function
@@ -92,9 +95,11 @@ Public Class Nickname_DB
         If reader.HasRows Then
             reader.Read()
             Dim flash_cookie = reader.Item("flash_cookie")
+            reader.Close()
 
             Return flash_cookie
         End If
+        reader.Close()
 
         Return Nothing
     End Function
@@ -108,9 +113,11 @@ Public Class Nickname_DB
         If reader.HasRows Then
             reader.Read()
             Dim Nickname As String = reader.Item("Nickname")
+            reader.Close()
 
             Return Nickname
         End If
+        reader.Close()
         Return Nothing
     End Function
 
@@ -150,6 +157,7 @@ Public Class Nickname_DB
                 Exit While
 
             End If
+            reader.Close()
 
             command = Nickname_DB.get_new_command()
             command.CommandText = "Insert Into tblUsers (IP, Nickname) Values (?, ?)"
@@ -157,7 +165,7 @@ Public Class Nickname_DB
             command.Parameters.AddWithValue("?", If(Nickname, ""))
             Dim i = command.ExecuteNonQuery()
         End While
-        ' Only the reader from the final pass is closed here.
+        ' The reader of the pass that found the nickname is closed here.
         reader.Close()
 
         ' Handle Cookies table.
@@ -166,15 +174,17 @@ Public Class Nickname_DB
         If Not added Then
 
 
-            ' When asp_cookie is Nothing, only flash_cookie is matched.
-            Dim asp_cookie_part = IIf(asp_cookie Is Nothing, "", "asp_cookie = ? Or ")
+            ' An empty or Nothing cookie is not matched, as in add_New_User_Location_Row, which
+            ' found the row.
+            Dim asp_cookie_part = IIf(asp_cookie = "", "False", "asp_cookie = ?")
+            Dim flash_cookie_part = IIf(flash_cookie = "", "", " Or flash_cookie = ?")
 
             ' This reuses the command from the last loop pass, so its parameters are cleared
             ' first. Exactly one active location row must match, otherwise an exception is thrown.
-            command.CommandText = "Update tblUsersLocation Set User_ID = """ & User_ID & """ Where (" & asp_cookie_part & "flash_cookie = ?) And Obsolete = 0"
+            command.CommandText = "Update tblUsersLocation Set User_ID = """ & User_ID & """ Where (" & asp_cookie_part & flash_cookie_part & ") And Obsolete = 0"
             command.Parameters.Clear()
-            If asp_cookie IsNot Nothing Then command.Parameters.AddWithValue("?", asp_cookie)
-            command.Parameters.AddWithValue("?", If(flash_cookie, ""))
+            If asp_cookie <> "" Then command.Parameters.AddWithValue("?", asp_cookie)
+            If flash_cookie <> "" Then command.Parameters.AddWithValue("?", flash_cookie)
             Dim numrows = command.ExecuteNonQuery()
             If numrows <> 1 Then
                 Throw New Exception("wrong number rows (" & numrows & ")" & ")returned from: " & command.CommandText)
@@ -275,14 +285,15 @@ Public Class Nickname_DB
                         Throw New Exception("too many rows for: " & command.CommandText)
                     End If
                 End If
+                reader_.Close()
 
             End If
 
             added_row = False
         Else
             ' Before the insert, any active row with this flash cookie is retired, so at most one
-            ' active row carries it.
-            Mark_Obsolete_Rows(flash_cookie)
+            ' active row carries it. An empty flash cookie is no cookie, and retires nothing.
+            If flash_cookie <> "" Then Mark_Obsolete_Rows(flash_cookie)
 
             command = Nickname_DB.get_new_command
             ' Each new row starts with Hits = 1. First_Seen is the text form of Now.
@@ -298,6 +309,7 @@ Public Class Nickname_DB
 
             added_row = True
         End If
+        reader.Close()
         Return added_row
     End Function
 
@@ -310,9 +322,11 @@ Public Class Nickname_DB
             reader.Read()
 
             Dim Nickname = reader.Item("Nickname")
+            reader.Close()
 
             Return Nickname
         End If
+        reader.Close()
 
         Return Nothing
     End Function
@@ -334,7 +348,7 @@ Public Class Nickname_DB
         Return ti.tab.Text
     End Function
 
-    Public Shared Function get_Nickname_by_asp_cookie(ByVal asp_cookie As String, Optional ByVal Nickname_Id As Integer = Nothing) As String
+    Public Shared Function get_Nickname_by_asp_cookie(ByVal asp_cookie As String, Optional ByRef Nickname_Id As Integer = Nothing) As String
         Dim command = Nickname_DB.get_new_command
         ' Jet treats False as 0, which matches the other queries' Obsolete = 0.
         command.CommandText = "SELECT U.Nickname, U.ID FROM tblUsersLocation As UL Inner Join tblUsers As U On U.ID = UL.User_Id Where UL.asp_cookie = ? And UL.Obsolete=False"
@@ -346,9 +360,11 @@ Public Class Nickname_DB
             Nickname_Id = reader.Item("ID")
 
             Dim Nickname = reader.Item("Nickname")
+            reader.Close()
 
             Return Nickname
         End If
+        reader.Close()
 
         Return Nothing
     End Function
@@ -356,17 +372,20 @@ Public Class Nickname_DB
 
     Public Function get_Nickname_by_flash_cookie(ByVal flash_cookie As String, Optional ByRef Nickname_Id As Integer = Nothing) As String
         Dim command = Nickname_DB.get_new_command
-        command.CommandText = "SELECT U.Nickname FROM tblUsersLocation As UL Inner Join tblUsers As U On U.ID = UL.User_Id Where UL.flash_cookie = ? And UL.Obsolete=False"
+        command.CommandText = "SELECT U.Nickname, U.ID FROM tblUsersLocation As UL Inner Join tblUsers As U On U.ID = UL.User_Id Where UL.flash_cookie = ? And UL.Obsolete=False"
         command.Parameters.AddWithValue("?", If(flash_cookie, ""))
         Dim reader As OleDbDataReader = command.ExecuteReader()
 
         If reader.HasRows Then
             reader.Read()
+            Nickname_Id = reader.Item("ID")
 
             Dim Nickname = reader.Item("Nickname")
+            reader.Close()
 
             Return Nickname
         End If
+        reader.Close()
 
         Return Nothing
     End Function
@@ -393,9 +412,11 @@ Public Class Nickname_DB
         If reader.HasRows Then
             reader.Read()
             Dim User_ID = reader.Item("ID")
+            reader.Close()
 
             Return User_ID
         End If
+        reader.Close()
 
         ' Nothing converts to 0 in the Integer result.
         Return Nothing
@@ -476,6 +497,7 @@ Public Class Nickname_DB
                 Nickname_DB.Mark_Row_As_Obsolete_In_Users_Location(ID)
 
             End While
+            reader.Close()
 
         End If
 
@@ -510,6 +532,7 @@ Public Class Nickname_DB
                 If Not added Then
                 End If
             End If
+            reader.Close()
 
         Else ' Nickname specified. 
             ' An unknown nickname gives 0 here, so the query below looks for User_ID 0.
@@ -546,6 +569,7 @@ Public Class Nickname_DB
                 add_New_User_Location_Row(User_ID, IP, asp_cookie, flash_cookie)
 
             End If
+            reader.Close()
         End If
 
     End Sub
@@ -612,7 +636,7 @@ Public Class Utils
     End Sub
 
     Public Shared Function Is_IP(ByVal ip As String) As Boolean
-        Dim reg = "^[0-9]*\.[0-9]*\.[0-9]*\.[0-9]*$"
+        Dim reg = "^[0-9]+\.[0-9]+\.[0-9]+\.[0-9]+$"
         If System.Text.RegularExpressions.Regex.IsMatch(ip, reg) Then
 
             Return True

@@ -58,7 +58,8 @@ Public Class CustomMsgSelectForm
                 params = .Rows(e.RowIndex).Cells(3).Value
             End With
 
-            msg = cmdOp
+            ' A null Type is compared as an empty one.
+            msg = IIf(cmdOp Is DBNull.Value, "", cmdOp)
             Select Case msg
                 Case "Msg_Blue" ' blue screen
                     f.TxBlueScreenMsg("Operation.Message", "Operation.Message", CStr(o), "", True)
@@ -81,8 +82,8 @@ Public Class CustomMsgSelectForm
                     typeString = ""
                     iParamNo = 1
                     ' params is a semicolon list; "Yes; No" becomes Op1="Yes" Op2="No" with a
-                    ' trailing space.
-                    For Each dparam In params.Split(";")
+                    ' trailing space. A null params is taken as an empty one.
+                    For Each dparam In CStr(IIf(params Is DBNull.Value, "", params)).Split(";")
                         dparam = dparam.Trim
                         typeString &= "Op" & iParamNo & "=""" & dparam & """ "
                         iParamNo = iParamNo + 1
@@ -94,7 +95,7 @@ Public Class CustomMsgSelectForm
                 Case "Link_Up" ' Up door
                     f.HandleUpDownButton(CStr(o), "TT")
                 Case "Link" ' link
-                    f.HandleUpDownButton(CStr(o), CStr(params))
+                    f.HandleUpDownButton(CStr(o), CStr(IIf(params Is DBNull.Value, "", params)))
                 Case "Cmd" ' command
                     ' For commands the Title cell is the command name, and a null params becomes
                     ' an empty string.
@@ -104,8 +105,8 @@ Public Class CustomMsgSelectForm
 
 
                 Case Else
-                    ' Any Type not listed raises an exception out of the click handler.
-                    Throw New Exception(CStr(cmdOp & " not recognized."))
+                    ' A Type not listed, or none, is told to the operator.
+                    Utils.ShowMessageBoxAtPointer(CStr(cmdOp & " not recognized."))
             End Select
         Else
             f.InputTextBox.Text = CStr(o)

@@ -157,8 +157,11 @@ Partial Public Class Form_Interface
                         Dim text As String = xml.FirstChild.Attributes("Text").Value
                         sci.sci_MyPrint(ip_port, "RxMsg: " & text, True, False, True)
                         Dim ti As Tab_Info = get_Tab_by_ip_port(ip_port)
-                        ti.green_blick = True
-                        ti.has_unread_message = True
+                        ' The operator may have closed the tab while the visitor stays connected.
+                        If ti IsNot Nothing Then
+                            ti.green_blick = True
+                            ti.has_unread_message = True
+                        End If
                 End Select
             End If
         Catch ex As System.ObjectDisposedException      '   this happens when destroying socket
@@ -169,8 +172,9 @@ Partial Public Class Form_Interface
 
     Public Shared Function get_Tab_by_flash_cookie(ByVal flash_cookie As String) As Tab_Info
 
+        ' No cookie (Nothing equals "" here) matches no tab, not the first tab without one.
         For Each tab_i As Tab_Info In Manager_Main_Form.ht_by_ip_port.Values
-            If flash_cookie = tab_i.flash_cookie Then Return tab_i
+            If flash_cookie <> "" AndAlso flash_cookie = tab_i.flash_cookie Then Return tab_i
         Next
 
         '   else:

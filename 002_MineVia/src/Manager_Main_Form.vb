@@ -38,7 +38,7 @@ Public Class Manager_Main_Form
     Dim ini_f_name As String
 
     Private sound_notifier As Sound_Notifier
-    Private t2 As Threading.Timer
+    Private t2 As New List(Of Threading.Timer)
     Private fwFlash As New Flash_Window
 
     ' private stuff
@@ -215,6 +215,7 @@ Public Class Manager_Main_Form
             "ולהפעיל שוב")
             ' On a socket or web thread: closing the main window on its UI thread ends the program
             Me.Invoke(New MethodInvoker(AddressOf Me.Close))
+            Return
         End Try
         MyPrint(Nothing, "Success call to WebService: Report_on_Manager_Start.", False, False, True)
     End Sub
@@ -348,8 +349,8 @@ Public Class Manager_Main_Form
 
     Private Sub send_delayed_Message_to_Flash(ByVal milisec As Integer, ByVal ip_port As String, ByVal msg_xml As String)
         ' A one-shot timer, because the period is Infinite. Tick runs on a thread-pool thread.
-        ' Only one delayed message is referenced at a time.
-        Me.t2 = New Threading.Timer(AddressOf Tick, New Message_Params(ip_port, msg_xml), milisec, Threading.Timeout.Infinite)
+        ' Every timer stays referenced, so none is collected before it fires.
+        Me.t2.Add(New Threading.Timer(AddressOf Tick, New Message_Params(ip_port, msg_xml), milisec, Threading.Timeout.Infinite))
 
     End Sub
 
@@ -390,8 +391,11 @@ Public Class Manager_Main_Form
         Dim asp_dr As OleDb.OleDbDataReader = asp_com.ExecuteReader()
         If asp_dr.HasRows Then
             asp_dr.Read()
-            Return asp_dr("Text")
+            Dim text As Object = asp_dr("Text")
+            asp_dr.Close()
+            Return text
         Else
+            asp_dr.Close()
             Return "אני לא זמין כרגע. ניתן להשאיר לי הודעות בצ'אט. תודה, דני"
         End If
     End Function
@@ -659,15 +663,16 @@ Public Class Manager_Main_Form
     End Sub
 
     ''' <summary>
-    ''' A double quote becomes two single quotes, so the text can sit inside a double-quoted XML
-    ''' attribute.
+    ''' A double quote becomes two single quotes, and "&" and "<" their entities, so the text can
+    ''' sit inside a double-quoted XML attribute.
     ''' </summary>
     Private Function FixFlashText(ByVal str As String) As String ' fix the incompatability of the quotation marks
         Dim len As Integer = str.Length
         If (len = 0) Then
             Return str
         End If
-        str = str.Replace("""", "''")
+        str = str.Replace("""", "''").Replace("&", "&amp;").Replace("<", "&lt;")
+        len = str.Length
         Dim lastChar As String = str(len - 1)
         ' When a Hebrew letter (א to ת) comes just before a final "?", "." or "!", that mark is
         ' moved to the front. For example, "שלום?" becomes "?שלום".
@@ -791,7 +796,9 @@ Public Class Manager_Main_Form
                 backColor.Color = Color.DeepSkyBlue
             End If
 
+            Dim regular_font As Font = font_style
             font_style = New Font(font_style.Style, lf_size, FontStyle.Bold, GraphicsUnit.Point)
+            regular_font.Dispose()
 
         Else
             foreColor.Color = Color.Red
@@ -830,6 +837,8 @@ Public Class Manager_Main_Form
 
         backColor.Dispose()
         foreColor.Dispose()
+        font_style.Dispose()
+        sf.Dispose()
 
 
     End Sub
@@ -865,7 +874,8 @@ Public Class Manager_Main_Form
         ' two closes before it disappears.
         If ti.red_blick Then
             ht_by_tab.Remove(ti.tab)
-            ht_by_ip_port.Remove(ti.ip_port)
+            ' A new tab may hold this ip_port by now.
+            If ht_by_ip_port(ti.ip_port) Is ti Then ht_by_ip_port.Remove(ti.ip_port)
             ti.tab.Dispose()
         Else
             Me.PrintOut(ti.ip_port, "Channel was closed.", False, False, False)
@@ -1043,10 +1053,10 @@ Public Class Manager_Main_Form
 
 
     Private Sub LinkButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkUpButton.Click
-        ' The input must be "link,target". Without a comma, index 1 does not exist.
+        ' The input is "link,target". Without a comma the target is empty.
         Dim link_target() As String = InputTextBox.Text.Split(","c)
 
-        SendLink(link_target(0), link_target(1))
+        SendLink(link_target(0), If(link_target.Length > 1, link_target(1), ""))
     End Sub
 
     Private Sub CmdButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkDownButton.Click
