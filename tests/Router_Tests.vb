@@ -46,9 +46,16 @@ Public Class Router_Tests
             End Using
             Assert.True(r.Wait_Log("Manager already connected on site " & Site(m) & ". New Connection rejected."))
             Assert.True(r.Counts_Are(1, 0))
-            m.Close()
-            Assert.True(r.Wait_Log("Manager of " & Site(m) & " disconnected."))
-            Assert.True(r.Counts_Are(0, 0))
+            ' Another site's manager and its visitor stay when this site's manager goes.
+            Using other As TcpClient = Connect(r.flash_port), visitor As TcpClient = Connect(r.flash_port)
+                Send(other, "<This_Is_Manager_Connection Site=""http://other/x""/>")
+                Assert.True(r.Counts_Are(2, 0))
+                Send(visitor, "<This_Is_Client_Connection Site=""http://other/x""/>" & Chr(0))
+                Assert.True(r.Counts_Are(2, 1))
+                m.Close()
+                Assert.True(r.Wait_Log("Manager of " & Site(m) & " disconnected."))
+                Assert.True(r.Counts_Are(1, 1))
+            End Using
         End Using
     End Sub
 
@@ -64,6 +71,24 @@ Public Class Router_Tests
             Assert.True(r.Counts_Are(1, 1))
             Send(v, "<Text_Message Site=""" & Site(m) & """ Text=""hello""/>" & Chr(0))
             Assert.True(m.Tab_Shows(ti, "RxMsg: hello"))
+            ' A message split across reads with another visitor's between its parts, then a
+            ' malformed one: each visitor's data is read on its own, and the malformed is dropped.
+            Dim u As TcpClient = Connect(r.flash_port)
+            Send(u, "<This_Is_Client_Connection Site=""" & Site(m) & """/>" & Chr(0))
+            Read_Message(u)
+            Dim tu As MineVia.Tab_Info = m.Tab(u.Client.LocalEndPoint.ToString)
+            Send(v, "<Text_Message Site=""" & Site(m) & """ Te")
+            Threading.Thread.Sleep(300)
+            Send(u, "<Text_Message Site=""" & Site(m) & """ Text=""from u""/>" & Chr(0))
+            Assert.True(m.Tab_Shows(tu, "RxMsg: from u"))
+            Send(v, "xt=""split""/>" & Chr(0))
+            Assert.True(m.Tab_Shows(ti, "RxMsg: split"))
+            Send(v, "<Text_Message Text=x/>" & Chr(0))
+            Threading.Thread.Sleep(300)
+            Send(v, "<Text_Message Site=""" & Site(m) & """ Text=""after""/>" & Chr(0))
+            Assert.True(m.Tab_Shows(ti, "RxMsg: after"))
+            u.Close()
+            Assert.True(Wait_For(Function() tu.closed))
             m.On_UI(Sub() m.form.MainTabControl.SelectedTab = ti.tab)
             m.Click(m.form.SendButton, "one")
             Assert.Equal("<Server_Message Type=""1"" Op=""one"" />", Read_Message(v))

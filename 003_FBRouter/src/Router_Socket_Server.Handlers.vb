@@ -30,7 +30,7 @@ Partial Public Class Router_Socket_Server
         If mrc Is Nothing Then Return
         mrc.clients_ip_port_ht.Remove(ip_port)
         _send_a_Message_to_Manager(mrc.site, "<ROUTER_Message Type=""FLASH_CONNECTION_TERMINATED"" IP_PORT=""" & ip_port & """ reason=""client-disconnected""/>")
-        nSessions -= 1
+        Threading.Interlocked.Decrement(nSessions)
         _Update_nSessions(nSessions)
     End Sub
 

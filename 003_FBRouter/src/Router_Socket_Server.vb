@@ -29,7 +29,8 @@ Partial Public Class Router_Socket_Server
     '''''''''''''''
     ' Public Varirable
     '''''''''''''''
-    Public mrc_ht_by_site As New Hashtable
+    ' Synchronized: socket threads add and remove sites while the timer reads them.
+    Public mrc_ht_by_site As Hashtable = Hashtable.Synchronized(New Hashtable)
 
     Public nManagers As Integer = 0
     Public nSessions As Integer = 0
@@ -102,7 +103,7 @@ Partial Public Class Router_Socket_Server
     Public Function get_mrc_by_IP(ByVal ip_port) As Manager_Router_Connection
         Dim soc As Socket = get_Soc_by_IP(ip_port)
 
-        For Each mrc As Manager_Router_Connection In mrc_ht_by_site.Values
+        For Each mrc As Manager_Router_Connection In CType(mrc_ht_by_site.Clone(), Hashtable).Values
             If mrc.manager_router_channel_socket Is soc Then
                 Return mrc
             End If
@@ -114,7 +115,7 @@ Partial Public Class Router_Socket_Server
     Public Function get_mrc_by_client_IP(ByVal ip_port) As Manager_Router_Connection
         Dim soc As Socket = get_Soc_by_IP(ip_port)
 
-        For Each mrc As Manager_Router_Connection In mrc_ht_by_site.Values
+        For Each mrc As Manager_Router_Connection In CType(mrc_ht_by_site.Clone(), Hashtable).Values
             If mrc.clients_ip_port_ht.Contains(ip_port) Then
                 Return mrc
             End If
@@ -148,13 +149,14 @@ Partial Public Class Router_Socket_Server
             Close_Flash_Connection(mrc.site, ip_port)
         Next
 
-        nManagers -= 1
+        Threading.Interlocked.Decrement(nManagers)
         _Update_nManagers(nManagers)
 
         mrc_ht_by_site.Remove(mrc.site)
 
-        nSessions = 0
-        _Update_nSessions(0)
+        ' Only this site's sessions end.
+        Threading.Interlocked.Add(nSessions, -mrc.clients_ip_port_ht.Count)
+        _Update_nSessions(nSessions)
     End Sub
 
     Private Sub Check_Disconnection(ByVal state As Object)
@@ -162,7 +164,7 @@ Partial Public Class Router_Socket_Server
         Dim now_time As Date = Now
         Dim remove_ht As Hashtable = New Hashtable
 
-        For Each mrc As Manager_Router_Connection In mrc_ht_by_site.Values
+        For Each mrc As Manager_Router_Connection In CType(mrc_ht_by_site.Clone(), Hashtable).Values
             If mrc.last_ping.AddSeconds(timeout_s) < now_time Then
                 remove_ht.Add(mrc, Nothing)
             End If
@@ -239,7 +241,7 @@ Partial Public Class Router_Socket_Server
                             "/>")
 
                     If site_reply Is Nothing Then
-                        nSessions += 1
+                        Threading.Interlocked.Increment(nSessions)
                         _Update_nSessions(nSessions)
                     Else
                         Close_Flash_Connection(site, ip_port)
@@ -275,7 +277,7 @@ Partial Public Class Router_Socket_Server
 
                     mrc_ht_by_site.Add(site, mrc)
 
-                    nManagers += 1
+                    Threading.Interlocked.Increment(nManagers)
                     _Update_nManagers(nManagers)
                     Return
             End Select
@@ -305,7 +307,8 @@ Partial Public Class Router_Socket_Server
     End Sub
 
     Private Last_broken_single_flash_msg As String = ""
-    Private Last_broken_flash_wraped_xml_msg As String = ""
+    ' What each connection sent that does not parse yet, by its ip_port.
+    Private Last_broken_flash_wraped_xml_msg As Hashtable = Hashtable.Synchronized(New Hashtable)
     Private null_ba As Byte() = New Byte() {0}
 
     Public Sub handle_Flash_Data_Received( _
@@ -314,19 +317,26 @@ Partial Public Class Router_Socket_Server
                 ByRef done_wait_for_next As Boolean) _
                 Implements Socket_Connection_Interface.handle_Flash_Data_Received
         Dim xml_doc As Xml.XmlDocument = New XmlDocument
-        Dim wraped_msg As String = "<root>" & Last_broken_flash_wraped_xml_msg & msg & "</root>"
+        Dim key As String = If(ip_port, "")
+        Dim wraped_msg As String = "<root>" & Last_broken_flash_wraped_xml_msg(key) & msg & "</root>"
         Try
             xml_doc.LoadXml(wraped_msg)
-        Catch ex As Exception
+        Catch ex As XmlException
             ' Failed to parse the XML, probably the message is broken because of buffer overflow or network problem
-            ' We will deal with thIs later
-            Last_broken_flash_wraped_xml_msg += msg
+            ' Data cut short fails where the wrapper's closing tag begins, and is kept for the next
+            ' read; data malformed before that is dropped.
+            Dim lines() As String = wraped_msg.Split(ControlChars.Lf)
+            If ex.LineNumber = lines.Length AndAlso ex.LinePosition > lines(lines.Length - 1).Length - "</root>".Length Then
+                Last_broken_flash_wraped_xml_msg(key) &= msg
+            Else
+                Last_broken_flash_wraped_xml_msg.Remove(key)
+            End If
             wait_for_next_Flash_data(ip_port)
             done_wait_for_next = True
             Return
         End Try
 
-        Last_broken_flash_wraped_xml_msg = ""
+        Last_broken_flash_wraped_xml_msg.Remove(key)
         For Each xml_e As XmlElement In xml_doc.ChildNodes
             Dim xml_e_str As String = xml_e.InnerXml
             If xml_e_str = Nothing AndAlso ip_port = Nothing Then
