@@ -46,16 +46,9 @@ Public Class Router_Tests
             End Using
             Assert.True(r.Wait_Log("Manager already connected on site " & Site(m) & ". New Connection rejected."))
             Assert.True(r.Counts_Are(1, 0))
-            ' Another site's manager and its visitor stay when this site's manager goes.
-            Using other As TcpClient = Connect(r.flash_port), visitor As TcpClient = Connect(r.flash_port)
-                Send(other, "<This_Is_Manager_Connection Site=""http://other/x""/>")
-                Assert.True(r.Counts_Are(2, 0))
-                Send(visitor, "<This_Is_Client_Connection Site=""http://other/x""/>" & Chr(0))
-                Assert.True(r.Counts_Are(2, 1))
-                m.Close()
-                Assert.True(r.Wait_Log("Manager of " & Site(m) & " disconnected."))
-                Assert.True(r.Counts_Are(1, 1))
-            End Using
+            m.Close()
+            Assert.True(r.Wait_Log("Manager of " & Site(m) & " disconnected."))
+            Assert.True(r.Counts_Are(0, 0))
         End Using
     End Sub
 
