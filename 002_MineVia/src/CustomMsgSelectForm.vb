@@ -57,9 +57,11 @@ Public Class CustomMsgSelectForm
                 cmdOp = .Rows(e.RowIndex).Cells(2).Value
                 params = .Rows(e.RowIndex).Cells(3).Value
             End With
+            ' A null Type or params cell is taken as an empty one.
+            If cmdOp Is DBNull.Value Then cmdOp = ""
+            If params Is DBNull.Value Then params = ""
 
-            ' A null Type is compared as an empty one.
-            msg = IIf(cmdOp Is DBNull.Value, "", cmdOp)
+            msg = cmdOp
             Select Case msg
                 Case "Msg_Blue" ' blue screen
                     f.TxBlueScreenMsg("Operation.Message", "Operation.Message", CStr(o), "", True)
@@ -82,8 +84,8 @@ Public Class CustomMsgSelectForm
                     typeString = ""
                     iParamNo = 1
                     ' params is a semicolon list; "Yes; No" becomes Op1="Yes" Op2="No" with a
-                    ' trailing space. A null params is taken as an empty one.
-                    For Each dparam In CStr(IIf(params Is DBNull.Value, "", params)).Split(";")
+                    ' trailing space.
+                    For Each dparam In params.Split(";")
                         dparam = dparam.Trim
                         typeString &= "Op" & iParamNo & "=""" & dparam & """ "
                         iParamNo = iParamNo + 1
@@ -95,7 +97,7 @@ Public Class CustomMsgSelectForm
                 Case "Link_Up" ' Up door
                     f.HandleUpDownButton(CStr(o), "TT")
                 Case "Link" ' link
-                    f.HandleUpDownButton(CStr(o), CStr(IIf(params Is DBNull.Value, "", params)))
+                    f.HandleUpDownButton(CStr(o), CStr(params))
                 Case "Cmd" ' command
                     ' For commands the Title cell is the command name, and a null params becomes
                     ' an empty string.
