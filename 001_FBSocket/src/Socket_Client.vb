@@ -61,7 +61,7 @@ Public Class Socket_Client
         Dim bytesToRead As Byte() = Get_Packet_Buffer()
         ' The buffer is passed as the state object, so the callback decodes the same array it was
         ' filled into.
-        Dim ar As IAsyncResult = client.GetStream().BeginRead(bytesToRead, 0, bytesToRead.Length, AddressOf New_Router_Message_Callback, bytesToRead)
+        client.GetStream().BeginRead(bytesToRead, 0, bytesToRead.Length, AddressOf New_Router_Message_Callback, bytesToRead)
 
         Return Nothing
     End Function
@@ -69,12 +69,12 @@ Public Class Socket_Client
     Public Sub _wait_for_next_message()
         Dim b As Byte() = Get_Packet_Buffer()
         Dim soc As Socket = client.Client
-        Dim ar As IAsyncResult = soc.BeginReceive(b, 0, b.Length, SocketFlags.None, AddressOf New_Router_Message_Callback, b)
+        soc.BeginReceive(b, 0, b.Length, SocketFlags.None, AddressOf New_Router_Message_Callback, b)
         'http://forums.msdn.microsoft.com/en-US/netfxnetcom/thread/10d665f6-a224-4273-9b15-737f8af9f295/
     End Sub
 
     Private Sub New_Router_Message_Callback(ByVal ar As IAsyncResult)
-        Dim nBytes As Object = -1
+        Dim nBytes As Integer = -1
         Try
             nBytes = client.Client.EndReceive(ar)
         Catch ex As Exception
@@ -85,8 +85,8 @@ Public Class Socket_Client
 
         Dim returnBuffer As Byte() = CType(ar.AsyncState, Byte())
         ' The decoder keeps the first bytes of a character split across two reads.
-        Dim recChars(utf8_decoder.GetCharCount(returnBuffer, 0, CInt(nBytes)) - 1) As Char
-        utf8_decoder.GetChars(returnBuffer, 0, CInt(nBytes), recChars, 0)
+        Dim recChars(utf8_decoder.GetCharCount(returnBuffer, 0, nBytes) - 1) As Char
+        utf8_decoder.GetChars(returnBuffer, 0, nBytes, recChars, 0)
         Dim recString As String = New String(recChars)
         ' Zero bytes read means the router closed the connection, so no further read is armed.
         If nBytes = 0 Then

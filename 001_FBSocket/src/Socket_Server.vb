@@ -26,11 +26,11 @@ Public Class Socket_Server
     ''' failed. If the Flash listener fails, the ASP listener is never started.
     ''' </summary>
     Public Function _start_TCP_Servers() As String
-        Dim Res As Object
+        Dim Res As String
         Res = do_Start_TCP_Server(Flash_TCP_Server_Socket, FLASH_TCP_LISTEN_PORT, "flash")
-        If Res IsNot Nothing Then Return CStr(Res)
+        If Res IsNot Nothing Then Return Res
         Res = do_Start_TCP_Server(Asp_TCP_Server_Socket, ASP_TCP_LISTEN_PORT, "asp")
-        Return CStr(Res)
+        Return Res
     End Function
 
     ''' <summary>
@@ -130,14 +130,14 @@ Public Class Socket_Server
         Dim strReturnData As String = Nothing
         get_Flash_Data(asyn, socketData, remote_ip_port, strReturnData)
 
-        Dim no_longer_used_as_the_socket_has_already_been_closed_and_end_of_Receive_fires_with_no_remote_ip As Boolean = False
+        Dim done_wait_for_next As Boolean = False
         ' Strips the null terminators used between Flash messages. A failed receive arrives as
         ' Chr(0), so the handler then gets an empty string.
         strReturnData = strReturnData.Replace(vbNullChar, "")
-        i.handle_Flash_Data_Received(remote_ip_port, strReturnData, no_longer_used_as_the_socket_has_already_been_closed_and_end_of_Receive_fires_with_no_remote_ip)
+        i.handle_Flash_Data_Received(remote_ip_port, strReturnData, done_wait_for_next)
         ' The handler sets this flag when the connection is gone. No new receive is armed for it
         ' then.
-        If no_longer_used_as_the_socket_has_already_been_closed_and_end_of_Receive_fires_with_no_remote_ip Then Exit Sub
+        If done_wait_for_next Then Exit Sub
         Try
             ' Re-arms by looking the socket up by "address:port". If it is no longer in the table,
             ' the lookup gives Nothing and the resulting error is swallowed.
@@ -260,7 +260,7 @@ Public Class Socket_Server
         For retry As Integer = 1 To 10   '1 sec
             Try
                 Dim soc As Socket
-                Dim c_ip_port As Object
+                Dim c_ip_port As String
                 Dim c As IEnumerator = Server_Sockets_ht.Keys.GetEnumerator
                 While c.MoveNext
                     soc = c.Current
