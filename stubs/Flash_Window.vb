@@ -7,6 +7,6 @@ Public Class Flash_Window
         FLASHW_ALL = 3
     End Enum
 
-    Public Sub a(ByVal form As Form, ByVal options As enuFlashOptions, ByVal count As Integer)
+    Public Sub Flash(ByVal form As Form, ByVal options As enuFlashOptions, ByVal count As Integer)
     End Sub
 End Class

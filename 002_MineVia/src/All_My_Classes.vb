@@ -130,7 +130,6 @@ Public Class Nickname_DB
         ' The loop makes at most two passes. If the nickname is missing, the first pass inserts it
         ' and the next pass selects it back to get its ID.
         While True
-            command = Nickname_DB.get_new_command
             ''''''''''' clienr connected.
             command = Nickname_DB.get_new_command
 
@@ -163,7 +162,7 @@ Public Class Nickname_DB
             command.CommandText = "Insert Into tblUsers (IP, Nickname) Values (?, ?)"
             command.Parameters.AddWithValue("?", IP)
             command.Parameters.AddWithValue("?", If(Nickname, ""))
-            Dim i = command.ExecuteNonQuery()
+            command.ExecuteNonQuery()
         End While
         ' The reader of the pass that found the nickname is closed here.
         reader.Close()
@@ -198,9 +197,9 @@ Public Class Nickname_DB
     ''' longer found.
     ''' </summary>
     Public Shared Sub Mark_Row_As_Obsolete_In_Users_Location(ByVal ID As Integer)
-        Dim command4 = Nickname_DB.get_new_command
-        command4.CommandText = "Update tblUsersLocation Set Obsolete = """ & 1 & """ Where ID = " & ID
-        command4.ExecuteNonQuery()
+        Dim command = Nickname_DB.get_new_command
+        command.CommandText = "Update tblUsersLocation Set Obsolete = """ & 1 & """ Where ID = " & ID
+        command.ExecuteNonQuery()
     End Sub
 
     ''' If more than on row has te same flash_cookie, then all those rows will be marked as obsolete and then a new row will be opened(with current data in VB.net).
@@ -481,7 +480,7 @@ Public Class Nickname_DB
                 cmd.CommandText = "Delete From tblUsersLocation Where flash_cookie = """" And asp_cookie = ?"
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("?", asp_cookie)
-                Dim DeletedRows = cmd.ExecuteNonQuery
+                cmd.ExecuteNonQuery()
             End If
 
             ' Active rows that have this flash cookie under a different non-empty asp cookie are
@@ -610,10 +609,10 @@ Public Class Utils
     ''' A fixed en-US culture keeps the month abbreviations in English whatever the machine's
     ''' culture.
     ''' </summary>
-    Private Shared EngFormay As Object = New System.Globalization.CultureInfo("en-us")
+    Private Shared EngFormat As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("en-us")
     Public Shared Function CurDateTimeString() As String
         ' Day without a leading zero, abbreviated month, two-digit year, 24-hour time.
-        Return DateTime.Now.ToString("d MMM yy HH:mm", EngFormay)
+        Return DateTime.Now.ToString("d MMM yy HH:mm", EngFormat)
     End Function
 
     Public Shared Function CurTimeString() As String

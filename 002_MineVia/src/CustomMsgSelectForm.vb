@@ -30,16 +30,16 @@ Public Class CustomMsgSelectForm
     End Sub
 
     ''' <summary>
-    ''' Despite its name this handles row-header clicks only; a left click sends the row by its
-    ''' Type, and any other button copies its Text into the main form's input box.
+    ''' A left click on a row's header sends the row by its Type, and any other button copies its
+    ''' Text into the main form's input box.
     ''' </summary>
-    Private Sub TblMessagesDataGridView_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles TblMessagesDataGridView.RowHeaderMouseClick
+    Private Sub TblMessagesDataGridView_RowHeaderMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles TblMessagesDataGridView.RowHeaderMouseClick
         Dim o As Object
         Dim cmdRes As Boolean, cmdCom As Object, cmdOp As Object
         Dim typeString As String
         Dim params As Object
         Dim iParamNo As Integer
-        Dim msg As Object
+
         Dim dparam As String
 
         ' Cells follow the grid's column order: 0 Text, 1 Title, 2 Type, 3 params.
@@ -61,8 +61,7 @@ Public Class CustomMsgSelectForm
             If cmdOp Is DBNull.Value Then cmdOp = ""
             If params Is DBNull.Value Then params = ""
 
-            msg = cmdOp
-            Select Case msg
+            Select Case cmdOp
                 Case "Msg_Blue" ' blue screen
                     f.TxBlueScreenMsg("Operation.Message", "Operation.Message", CStr(o), "", True)
                 Case "Msg_Custom"
@@ -108,7 +107,7 @@ Public Class CustomMsgSelectForm
 
                 Case Else
                     ' A Type not listed, or none, is told to the operator.
-                    Utils.ShowMessageBoxAtPointer(CStr(cmdOp & " not recognized."))
+                    Utils.ShowMessageBoxAtPointer(cmdOp & " not recognized.")
             End Select
         Else
             f.InputTextBox.Text = CStr(o)
@@ -121,7 +120,7 @@ Public Class CustomMsgSelectForm
     Private Sub TblMessagesDataGridView_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TblMessagesDataGridView.MouseClick
         Dim hit As DataGridView.HitTestInfo = TblMessagesDataGridView.HitTest(e.X, e.Y)
         If hit.Type = DataGridViewHitTestType.RowHeader AndAlso System.Type.GetType("Mono.Runtime") IsNot Nothing Then
-            TblMessagesDataGridView_CellContentClick(sender, New DataGridViewCellMouseEventArgs(-1, hit.RowIndex, e.X, e.Y, e))
+            TblMessagesDataGridView_RowHeaderMouseClick(sender, New DataGridViewCellMouseEventArgs(-1, hit.RowIndex, e.X, e.Y, e))
         End If
     End Sub
 

@@ -56,8 +56,7 @@ Partial Public Class Form_Interface
     End Function
 
     Private Function get_Tab_by_ip_port(ByVal ip_port As String) As Tab_Info
-        Dim ti As Tab_Info = Manager_Main_Form.ht_by_ip_port(ip_port)
-        Return ti
+        Return Manager_Main_Form.ht_by_ip_port(ip_port)
     End Function
     Sub handle_Flash_Data_Received(ByVal ip_port As String, ByVal strReturnData As String, ByRef done_wait_for_next As Boolean)
 
@@ -125,15 +124,15 @@ Partial Public Class Form_Interface
 
                             '       check if this cookie is already saved in the Data base:
                             Dim fdb As New Nickname_DB
-                            Dim nn_1 = fdb.get_Nickname_by_flash_cookie(flash_cookie, 0)
+                            Dim nickname = fdb.get_Nickname_by_flash_cookie(flash_cookie, 0)
                             Dim msg As String
-                            If Not nn_1 Is Nothing Then
+                            If Not nickname Is Nothing Then
                                 '       CERTAIN GENDER. (by name of db) 
-                                change_Tab_Title(ti, nn_1, flash_cookie)
-                                sci.sci_MyPrint(Nothing, "Channel " & ti.ip_port & " identified as " & nn_1 & " by Flash Cookie Message.", False, False, True)
+                                change_Tab_Title(ti, nickname, flash_cookie)
+                                sci.sci_MyPrint(Nothing, "Channel " & ti.ip_port & " identified as " & nickname & " by Flash Cookie Message.", False, False, True)
 
-                                Dim is_male = Nickname_DB.Is_Male_by_Nickname(nn_1)
-                                msg = "שלום " & nn_1 & " ברוך שובך"
+                                Dim is_male = Nickname_DB.Is_Male_by_Nickname(nickname)
+                                msg = "שלום " & nickname & " ברוך שובך"
                             Else
                                 msg = "שלום וברוכים הבאים"
                             End If
@@ -141,7 +140,7 @@ Partial Public Class Form_Interface
                                                         Manager_Main_Form.create_Server_Message("Operation.Message", "OperationMessage", msg, ""))
                             sci.sci_MyPrint(ip_port, "Sent BlueMsg: " & msg, False, False, True)
                             '       ** SO UNBLOCK BLUE BUTTONS!!
-                            Nickname_DB.handle_Received_Cookie(ip, "", flash_cookie, nn_1)
+                            Nickname_DB.handle_Received_Cookie(ip, "", flash_cookie, nickname)
                         End If
 
                     Case "Ping_and_Info"
@@ -207,16 +206,16 @@ Partial Public Class Form_Interface
         End Try
 
         '       xml get:
-        Dim fab_attributes = xml.FirstChild.Attributes
-        Dim ip As String = fab_attributes("IP").Value
-        Dim site = fab_attributes("Site").Value
-        Dim OpType As String = fab_attributes("OpType").Value
-        Dim asp_cookie = fab_attributes("Cookie_Id").Value
+        Dim attributes = xml.FirstChild.Attributes
+        Dim ip As String = attributes("IP").Value
+        Dim site = attributes("Site").Value
+        Dim OpType As String = attributes("OpType").Value
+        Dim asp_cookie = attributes("Cookie_Id").Value
 
         Select Case OpType
             Case "1"
-                Dim link = fab_attributes("Link").Value
-                Dim args = fab_attributes("Args").Value
+                Dim link = attributes("Link").Value
+                Dim args = attributes("Args").Value
 
                 If link = "Flash_Cookie" Then
 
@@ -274,18 +273,18 @@ Partial Public Class Form_Interface
                 End If
 
             Case "2"
-                Dim user_name = fab_attributes("UserName").Value
-                Dim first_name = fab_attributes("FirstName").Value
-                Dim last_name = fab_attributes("LastName").Value
-                Dim gander = fab_attributes("Gender").Value
-                Dim living_area = fab_attributes("LivingArea").Value
-                Dim belief_status = fab_attributes("BelifStatus").Value
-                Dim occupation = fab_attributes("Occupation").Value
-                Dim hobbies = fab_attributes("Hobbies").Value
-                Dim marital_status = fab_attributes("MaritalStatus").Value
-                Dim age As Object = fab_attributes("Age").Value
+                Dim user_name = attributes("UserName").Value
+                Dim first_name = attributes("FirstName").Value
+                Dim last_name = attributes("LastName").Value
+                Dim gender = attributes("Gender").Value
+                Dim living_area = attributes("LivingArea").Value
+                Dim belief_status = attributes("BelifStatus").Value
+                Dim occupation = attributes("Occupation").Value
+                Dim hobbies = attributes("Hobbies").Value
+                Dim marital_status = attributes("MaritalStatus").Value
+                Dim age As Object = attributes("Age").Value
                 age = CInt(IIf(age = "", -1, age))
-                Dim email = fab_attributes("Email").Value
+                Dim email = attributes("Email").Value
 
                 Dim ti As Tab_Info = get_Tab_by_asp_cookie(asp_cookie)
                 If Not ti Is Nothing Then ti.green_blick = True
@@ -295,7 +294,7 @@ Partial Public Class Form_Interface
                                 " user_name=" & user_name & vbCrLf & _
                                 " first_name=" & first_name & vbCrLf & _
                                 " last_name=" & last_name & vbCrLf & _
-                                " gender=" & gander & vbCrLf & _
+                                " gender=" & gender & vbCrLf & _
                                 " living_area=" & living_area & vbCrLf & _
                                 " belief_status=" & belief_status & vbCrLf & _
                                 " ocupation=" & occupation & vbCrLf & _

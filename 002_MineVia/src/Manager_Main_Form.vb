@@ -146,8 +146,8 @@ Public Class Manager_Main_Form
             End If
 
             Dim ip_port As String = rm.GetAttribute("IP_PORT")
-            Dim msg_Type As Object = rm.GetAttribute("Type")
-            Dim msg_data_Content As Object = rm.InnerXml
+            Dim msg_Type As String = rm.GetAttribute("Type")
+            Dim msg_data_Content As String = rm.InnerXml
 
             Select Case msg_Type
                 Case "NEW_FLASH_CONNECTION"
@@ -240,12 +240,12 @@ Public Class Manager_Main_Form
         MyPrint(Nothing, "using " & mode & " mode.", False, True, True)
     End Sub
 
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub Manager_Main_Form_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Dim sr As New System.IO.StreamReader(IO.Directory.GetCurrentDirectory() + "\" + ini_f_name)
         ' Holds at most 26 non-comment lines. Lines starting with "#" are skipped, but blank lines
         ' count. The first ten are read by position below.
         Dim ini_params(25) As String
-        Dim cnt: cnt = 0
+        Dim cnt As Integer = 0
 
         Do
             Dim line As String = sr.ReadLine()
@@ -311,7 +311,7 @@ Public Class Manager_Main_Form
         Me.sound_notifier = New Sound_Notifier(Me)
 
         Dim browse_site As String = WEB_ADDR
-        Dim pos As Object = browse_site.IndexOf("//")
+        Dim pos As Integer = browse_site.IndexOf("//")
         If pos <> -1 Then
             ' remove Http:// or Https://
             browse_site = browse_site.Substring(pos + 2)
@@ -331,7 +331,7 @@ Public Class Manager_Main_Form
     ''' The timer stops first, then the visitor sockets close, and the exit report is made last and
     ''' synchronously.
     ''' </summary>
-    Private Sub Form1_Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Manager_Main_Form_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Shutting_Down = True ' closing the router connection below is no lost connection
         t.Close()
         server.Close_All_Flash_Sockets(True)
@@ -378,7 +378,7 @@ Public Class Manager_Main_Form
         Select Case Me.WindowState
             Case FormWindowState.Normal
                 ' Only Normal passes FLASHW_STOP. Minimized and Maximized take no action.
-                fwFlash.a(Me, Flash_Window.enuFlashOptions.FLASHW_STOP, 0)
+                fwFlash.Flash(Me, Flash_Window.enuFlashOptions.FLASHW_STOP, 0)
             Case FormWindowState.Minimized
             Case FormWindowState.Maximized
         End Select
@@ -404,7 +404,7 @@ Public Class Manager_Main_Form
         ' print the message depending on the policy and the type
 
         If WindowState = FormWindowState.Minimized Then
-            fwFlash.a(Me, Flash_Window.enuFlashOptions.FLASHW_ALL, 9999)
+            fwFlash.Flash(Me, Flash_Window.enuFlashOptions.FLASHW_ALL, 9999)
         End If
 
         ' Outgoing "Tx" lines never play a sound. A line containing "RxClick" plays the click
@@ -545,7 +545,7 @@ Public Class Manager_Main_Form
             If Not Send_String("<Server_Message Type=""1"" Op=""" & FixFlashText(q_txt) & """ />") Then
                 Return
             End If
-            Dim str As Object = WhoIsSelected()
+            Dim str As String = WhoIsSelected()
 
             If str Is "Everyone" Then
                 PrintOut(Nothing, "Sent Msg to Everyone: " & q_txt, False, False, True)
@@ -584,9 +584,9 @@ Public Class Manager_Main_Form
 
 
     Public Sub ButtonActionPrintOut(ByVal action As String, Optional ByVal str As String = Nothing)
-        Dim q_text As Object = IIf(str Is Nothing, "", ": " & str)
+        Dim q_text As String = IIf(str Is Nothing, "", ": " & str)
 
-        Dim str2 As Object = WhoIsSelected()
+        Dim str2 As String = WhoIsSelected()
 
         If str2 Is "no one" Then
             Utils.ShowMessageBoxAtPointer("Tab is not operational anymore.")
@@ -602,7 +602,7 @@ Public Class Manager_Main_Form
 
     Private Function SendLink(ByVal link As String, ByVal target As String) As Boolean
         ' check if link is of either link or file type
-        Dim ext As Object = link.Substring(link.LastIndexOf(".") + 1).ToLower
+        Dim ext As String = link.Substring(link.LastIndexOf(".") + 1).ToLower
         ' look for important file extensions
         Select Case ext
             Case "exe", "doc", "zip"
@@ -657,8 +657,7 @@ Public Class Manager_Main_Form
     End Sub
 
     Private Sub SeeYouByeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SeeYouByeButton.Click
-        Dim result As Boolean = Send_String("<Server_Message Type=""2"" Op=""Operation.SeeYouBye"" />")
-        If Not result Then Return
+        If Not Send_String("<Server_Message Type=""2"" Op=""Operation.SeeYouBye"" />") Then Return
         Me.ButtonActionPrintOut("SeeYouBye")
     End Sub
 
@@ -752,7 +751,7 @@ Public Class Manager_Main_Form
     Private Sub RestartFlashButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DebugButton.Click
         ' The target is forced to Everyone so that the restart is broadcast.
         ToComboBox.SelectedIndex = 0
-        Dim asFuncName As Object = "Operation.RestartFlash"
+        Dim asFuncName As String = "Operation.RestartFlash"
         Send_String("<Server_Message Type=""2"" Op=""" & asFuncName & """ />")
         ButtonActionPrintOut(asFuncName)
     End Sub
@@ -983,8 +982,7 @@ Public Class Manager_Main_Form
 
         ht_by_ip_port.Remove(ti.ip_port)
         ti.closed = True
-        ' These strings convert as hex: A3, 9A, 89 give 163, 154, 137.
-        Dim bg_col As Color = System.Drawing.Color.FromArgb("&HA3", "&H9A", "&H89")
+        Dim bg_col As Color = System.Drawing.Color.FromArgb(&HA3, &H9A, &H89)
         ti.text_box.BackColor = bg_col
 
         RefreshDelegate()

@@ -55,8 +55,7 @@ Public Class Manager_as_Server
 
     Public Function start_IP_Servers() As String Implements FB_Socket.Socket_Connection_Interface.start_IP_Servers
         Me.fi.MyPrint(Nothing, "Listening on TCP ports, Flash:" & Me.FLASH_TCP_LISTEN_PORT & " Asp:" & Me.ASP_TCP_LISTEN_PORT & ".", False, True, True)
-        Dim res = MyBase._start_TCP_Servers()
-        Return res
+        Return MyBase._start_TCP_Servers()
     End Function
 
     Public Sub handle_Asp_Data_Received(ByVal data_str As String) Implements FB_Socket.Socket_Connection_Interface.handle_Asp_Data_Received
