@@ -41,7 +41,7 @@ Partial Public Class Router_Socket_Server
     Public Sub New(ByVal FLASH_TCP_LISTEN_PORT As Integer, ByVal ASP_TCP_LISTEN_PORT As Integer, ByVal TCP_TIMEOUT As Integer, ByVal rsf As FB_Router_Form)
         MyBase.New(FLASH_TCP_LISTEN_PORT, ASP_TCP_LISTEN_PORT, TCP_TIMEOUT)
         Me.rsf = rsf
-        ci = ci
+
 
 
         t = New System.Threading.Timer(AddressOf Check_Disconnection, Nothing, 10 * 1000, 5 * 1000)
@@ -113,7 +113,7 @@ Partial Public Class Router_Socket_Server
     End Function
 
     Public Function get_mrc_by_client_IP(ByVal ip_port) As Manager_Router_Connection
-        Dim soc As Socket = get_Soc_by_IP(ip_port)
+
 
         For Each mrc As Manager_Router_Connection In CType(mrc_ht_by_site.Clone(), Hashtable).Values
             If mrc.clients_ip_port_ht.Contains(ip_port) Then
@@ -211,7 +211,7 @@ Partial Public Class Router_Socket_Server
                 Return
             End If
 
-            Dim type As Object = e.Attributes("Type").Value
+            Dim type As String = e.Attributes("Type").Value
             Select Case type
                 Case "FLASH_MESSAGE"
                     _send_a_Message( _
@@ -290,7 +290,7 @@ Partial Public Class Router_Socket_Server
                 mrc.clients_ip_port_ht.Add(ip_port, Nothing)
             End If
 
-            Dim error_string As Object = _send_a_Message_to_Manager( _
+            Dim error_string As String = _send_a_Message_to_Manager( _
                             mrc.site, _
                             "<ROUTER_Message " & _
                             "Type=""FLASH_DATA"" " & _
@@ -363,11 +363,9 @@ Partial Public Class Router_Socket_Server
     End Sub
 
     Public Function _send_a_Message_to_Manager(ByVal site As String, ByVal msg As String) As String
-        Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(msg)
         Dim mrc As Manager_Router_Connection = get_mrc_by_Site(site)
         If mrc IsNot Nothing AndAlso mrc.manager_router_channel_socket IsNot Nothing Then
-            Dim rc As Object = _send_a_Message(mrc.manager_router_channel_socket, msg)
-            Return rc
+            Return _send_a_Message(mrc.manager_router_channel_socket, msg)
         Else
             Return "Manager is absent for Site " & site
         End If

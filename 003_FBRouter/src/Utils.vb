@@ -6,7 +6,7 @@ Public Class Utils
 
     Private SubSite As String
 
-    Private Shared EngFormay As Object = New System.Globalization.CultureInfo("en-us")
+    Private Shared EngFormat As CultureInfo = New System.Globalization.CultureInfo("en-us")
     ''''''''''''''''''''''
     ' Scroll text to bottom
     ''''''''''''''''''''''
@@ -31,7 +31,7 @@ Public Class Utils
     ' Returns some time()
     '''''''''''''''''''''
     Public Shared Function CurDateTimeString() As String
-        Return Date.Now.ToString("d MMM HH:mm:ss", EngFormay)
+        Return Date.Now.ToString("d MMM HH:mm:ss", EngFormat)
     End Function
 
     '''''''''''''''''''''
