@@ -173,17 +173,11 @@ Public Class Nickname_DB
         If Not added Then
 
 
-            ' An empty or Nothing cookie is not matched, as in add_New_User_Location_Row, which
-            ' found the row.
-            Dim asp_cookie_part = IIf(asp_cookie = "", "False", "asp_cookie = ?")
-            Dim flash_cookie_part = IIf(flash_cookie = "", "", " Or flash_cookie = ?")
-
             ' This reuses the command from the last loop pass, so its parameters are cleared
-            ' first. Exactly one active location row must match, otherwise an exception is thrown.
-            command.CommandText = "Update tblUsersLocation Set User_ID = """ & User_ID & """ Where (" & asp_cookie_part & flash_cookie_part & ") And Obsolete = 0"
+            ' first. The row is matched by its cookies as add_New_User_Location_Row found it.
+            ' Exactly one active location row must match, otherwise an exception is thrown.
             command.Parameters.Clear()
-            If asp_cookie <> "" Then command.Parameters.AddWithValue("?", asp_cookie)
-            If flash_cookie <> "" Then command.Parameters.AddWithValue("?", flash_cookie)
+            command.CommandText = "Update tblUsersLocation Set User_ID = """ & User_ID & """ Where " & Cookies_Condition(command, asp_cookie, flash_cookie) & " And Obsolete = 0"
             Dim numrows = command.ExecuteNonQuery()
             If numrows <> 1 Then
                 Throw New Exception("wrong number rows (" & numrows & ")" & ")returned from: " & command.CommandText)
@@ -215,6 +209,21 @@ Public Class Nickname_DB
         Return NumOfChanges
     End Function
 
+    ''' <summary>
+    ''' The condition "(asp_cookie = ? Or flash_cookie = ?)" for the cookies given; an empty or
+    ''' Nothing cookie is not matched. Their values are added to the command's parameters.
+    ''' </summary>
+    Private Shared Function Cookies_Condition(ByVal command As OleDbCommand, ByVal asp_cookie As String, ByVal flash_cookie As String) As String
+        ' The literal False keeps the WHERE clause valid when only a flash cookie is given, as in
+        ' "(False Or flash_cookie = ?)". Parameters are positional, so they must be added in this
+        ' order: asp cookie first, then flash cookie.
+        Dim asp_cookie_part = IIf(asp_cookie = "", "False", "asp_cookie = ?")
+        Dim flash_cookie_part = IIf(flash_cookie = "", "", " Or flash_cookie = ?")
+        If asp_cookie <> "" Then command.Parameters.AddWithValue("?", asp_cookie)
+        If flash_cookie <> "" Then command.Parameters.AddWithValue("?", flash_cookie)
+        Return "(" & asp_cookie_part & flash_cookie_part & ")"
+    End Function
+
     ' IP parameter is just used for debugging.(if an error occured we can print the IP to the log file).
     ' Retruns true if a new row inserted. False if an existing row is found. 
     Private Shared Function add_New_User_Location_Row(ByVal User_ID As Integer, ByVal IP As String, ByVal asp_cookie As String, ByVal flash_cookie As String) As Boolean
@@ -225,15 +234,7 @@ Public Class Nickname_DB
         Dim added_row As Boolean = False
         Dim command = Nickname_DB.get_new_command
 
-        ' The literal False keeps the WHERE clause valid when only a flash cookie is given, as in
-        ' "(False Or flash_cookie = ?)". Parameters are positional, so they must be added in this
-        ' order: asp cookie first, then flash cookie.
-        Dim asp_cookie_part = IIf(asp_cookie = "", "False", "asp_cookie = ?")
-        Dim flash_cookie_part = IIf(flash_cookie = "", "", " Or flash_cookie = ?")
-
-        command.CommandText = "SELECT * FROM tblUsersLocation Where (" & asp_cookie_part & flash_cookie_part & ") And Obsolete = 0"
-        If asp_cookie <> "" Then command.Parameters.AddWithValue("?", asp_cookie)
-        If flash_cookie <> "" Then command.Parameters.AddWithValue("?", flash_cookie)
+        command.CommandText = "SELECT * FROM tblUsersLocation Where " & Cookies_Condition(command, asp_cookie, flash_cookie) & " And Obsolete = 0"
         Dim reader As OleDbDataReader = command.ExecuteReader()
 
         ' The first active row matching either cookie is kept. Its asp_cookie is overwritten when

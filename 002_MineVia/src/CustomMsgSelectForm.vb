@@ -39,7 +39,6 @@ Public Class CustomMsgSelectForm
         Dim typeString As String
         Dim params As Object
         Dim iParamNo As Integer
-
         Dim dparam As String
 
         ' Cells follow the grid's column order: 0 Text, 1 Title, 2 Type, 3 params.
@@ -98,9 +97,8 @@ Public Class CustomMsgSelectForm
                 Case "Link" ' link
                     f.HandleUpDownButton(CStr(o), CStr(params))
                 Case "Cmd" ' command
-                    ' For commands the Title cell is the command name, and a null params becomes
-                    ' an empty string.
-                    f.HandleCmdButton(CStr(cmdCom), CStr(IIf(params Is DBNull.Value, "", params)))
+                    ' For commands the Title cell is the command name.
+                    f.HandleCmdButton(CStr(cmdCom), CStr(params))
                 Case "UnAvMsg"
                     Utils.ShowMessageBoxAtPointer("שורה זו ניתן רק לערוך" & vbCrLf & "לשימוש הודעת העדרות")
 

@@ -10,7 +10,6 @@ Partial Public Class Router_Socket_Server
     ' Private Variables
     ''''''''''''''''''
     Private rsf As FB_Router_Form
-    Private ci As FB_Socket.Socket_Connection_Interface
 
     Class Manager_Router_Connection
         Public site As String
@@ -41,7 +40,6 @@ Partial Public Class Router_Socket_Server
     Public Sub New(ByVal FLASH_TCP_LISTEN_PORT As Integer, ByVal ASP_TCP_LISTEN_PORT As Integer, ByVal TCP_TIMEOUT As Integer, ByVal rsf As FB_Router_Form)
         MyBase.New(FLASH_TCP_LISTEN_PORT, ASP_TCP_LISTEN_PORT, TCP_TIMEOUT)
         Me.rsf = rsf
-
 
 
         t = New System.Threading.Timer(AddressOf Check_Disconnection, Nothing, 10 * 1000, 5 * 1000)
@@ -113,8 +111,6 @@ Partial Public Class Router_Socket_Server
     End Function
 
     Public Function get_mrc_by_client_IP(ByVal ip_port) As Manager_Router_Connection
-
-
         For Each mrc As Manager_Router_Connection In CType(mrc_ht_by_site.Clone(), Hashtable).Values
             If mrc.clients_ip_port_ht.Contains(ip_port) Then
                 Return mrc
