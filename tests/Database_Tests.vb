@@ -185,8 +185,7 @@ Public Class Manager_Database_Jobs_Tests
         Dim header_click = Sub(row As Integer, button As MouseButtons)
                                m.On_UI(Sub()
                                            Dim r As Rectangle = grid.GetRowDisplayRectangle(row, False)
-                                           GetType(DataGridView).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                                               .Invoke(grid, {New MouseEventArgs(button, 1, grid.RowHeadersWidth \ 2, r.Y + r.Height \ 2, 0)})
+                                           Mouse_Click(grid, button, grid.RowHeadersWidth \ 2, r.Y + r.Height \ 2)
                                        End Sub)
                            End Sub
         header_click(0, MouseButtons.Left)
@@ -198,10 +197,7 @@ Public Class Manager_Database_Jobs_Tests
         header_click(3, MouseButtons.Left)
         Assert.Equal("<Server_Message Type=""5"" cmdType = ""javascript"" cmd = ""parent.showTitle"" cmdArgs = ""x""  />", Read_Message(c))
         ' A row with no Type, which the operator is told of.
-        m.form.BeginInvoke(New Action(Sub() header_click(4, MouseButtons.Left)))
-        Dim box As Form = m.Message_Box()
-        Assert.NotNull(box)
-        box.Invoke(New Action(AddressOf box.Close))
+        Assert.True(m.Box_From(Sub() header_click(4, MouseButtons.Left)))
         header_click(0, MouseButtons.Right)
         Assert.Equal("Hi there", m.On_UI(Function() m.form.InputTextBox.Text))
         m.On_UI(Sub()

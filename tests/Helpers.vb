@@ -54,6 +54,12 @@ Module Helpers
         Return l.ToArray()
     End Function
 
+    ''' <summary>A click as the control gets it from the mouse, at x, y; run on the control's thread.</summary>
+    Public Sub Mouse_Click(ByVal c As Control, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
+        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+            .Invoke(c, {New MouseEventArgs(button, 1, x, y, 0)})
+    End Sub
+
     Public Function Read_Message(ByVal c As TcpClient) As String
         Return Text.Encoding.UTF8.GetString(Read_Until_Zero(c)).TrimEnd(Chr(0))
     End Function

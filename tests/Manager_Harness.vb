@@ -127,7 +127,12 @@ Public Class Manager_Harness
 
     ''' <summary>Clicks a button whose answer is a message box, and closes the box.</summary>
     Public Function Click_To_Box(ByVal button As Button, Optional ByVal input As String = Nothing) As Boolean
-        form.BeginInvoke(New Action(Sub() Click(button, input)))
+        Return Box_From(Sub() Click(button, input))
+    End Function
+
+    ''' <summary>Does, on the window's thread, what the operator does whose answer is a message box, and closes the box.</summary>
+    Public Function Box_From(ByVal action As Action) As Boolean
+        form.BeginInvoke(action)
         Dim box As Form = Message_Box()
         If box Is Nothing Then Return False
         box.Invoke(New Action(AddressOf box.Close))

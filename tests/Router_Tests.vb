@@ -92,8 +92,7 @@ Public Class Router_Tests
             ' manager still hears the router.
             m.form.BeginInvoke(New Action(Sub()
                                               Dim tr As Rectangle = m.form.MainTabControl.GetTabRect(m.form.MainTabControl.TabPages.IndexOf(ti.tab))
-                                              GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                                                  .Invoke(m.form.MainTabControl, {New MouseEventArgs(MouseButtons.Right, 1, tr.X + 5, tr.Y + 5, 0)})
+                                              Mouse_Click(m.form.MainTabControl, MouseButtons.Right, tr.X + 5, tr.Y + 5)
                                           End Sub))
             Dim box As Form = m.Message_Box()
             box.Invoke(New Action(Sub() box.Controls.OfType(Of Button).First(Function(b) b.Text = "Yes").PerformClick()))
